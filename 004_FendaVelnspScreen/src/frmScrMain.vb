@@ -1,0 +1,232 @@
+Imports System.Threading
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' Tray-only main form: it is borderless, minimized and kept out of the taskbar, so the tray icon
+''' menu and the hotkey are its only entry points. Each action builds a new clsScreenshot, so no
+''' capture state is shared between clicks.
+''' </summary>
+Public Class frmScrMain
+
+    Inherits System.Windows.Forms.Form
+
+#Region "DllImport"
+    <DllImport("user32", EntryPoint:="RegisterHotKey", CharSet:=CharSet.Auto, SetLastError:=True)> Private Shared Function RegisterHotKey(ByVal parHWnd As IntPtr, ByVal parID As Integer, ByVal parFsModifiers As Integer, ByVal parVk As Integer) As IntPtr
+    End Function
+#End Region
+
+
+#Region "New"
+    Public Sub New()
+
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        'Add any initialization after the InitializeComponent() call
+        mtdScrNew()
+    End Sub
+
+
+    Private Sub mtdScrNew()
+    End Sub
+#End Region
+
+#Region "Events"
+    Private Sub frmScrMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' The form must stay hidden. Only the tray icon is shown to the user.
+        Me.Visible = False
+        Me.notifyFendaVel.Visible = True
+    End Sub
+
+    Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
+        ' Closing disposes the components container, which holds the tray icon, so the icon is
+        ' removed too.
+        Me.Close()
+    End Sub
+
+    Private Sub mnuScreenshotTotalClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotTotalClipboard.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToClipboard)
+        Catch ex As Exception
+            ' Failures are shown as a message and not rethrown, so one failed capture does not end
+            ' the tray application.
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+    Private Sub mnuScreenshotTotalFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotTotalFile.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFile)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+
+    Private Sub mnuScreenshotSelectPartToClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotSelectPartToClipboard.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            clsScreenshotMonitor1.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToClipboard)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+    Private Sub mnuScreenshotSelectPartToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotSelectPartToFile.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            clsScreenshotMonitor1.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToFile)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+
+    Private Sub mnuScreenshotTotalMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotTotalMail.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFendaVel)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+
+    Private Sub mnuScreenshotSelectPartToMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotSelectPartToMail.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            clsScreenshotMonitor1.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToFendaVel)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+
+    Private Sub mnuScreenShotSelectAppToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotSelectAppToFile.Click
+        Dim frmScrAppSelect1 As New frmScrAppSelect
+        Dim RectangleApp1 As Rectangle
+        Dim clsScreenShot1 As New clsScreenShot
+
+        ' Cancelling the application choice captures nothing, so no file, clipboard or mail action
+        ' happens.
+        If frmScrAppSelect1.ShowDialog() = DialogResult.OK Then
+            Try
+                'rectangle genereren vanuit geselecteerde applicatie
+                RectangleApp1 = frmScrAppSelect1.prpRectangleGet
+
+                ' The pause gives the closed selection dialog time to disappear from the screen.
+                ' Otherwise it can still be painted inside the captured rectangle.
+                Thread.Sleep(250)
+
+                'screenshot van rectangle maken
+                clsScreenShot1.mtdScreenshotPartGet(RectangleApp1)
+
+                ' Capture is finished by this point. Only after this pause is focus moved back to
+                ' this form before saving.
+                Thread.Sleep(250)
+
+                'focus instellen op huidige form
+                clsMtdWindow.mtdWindowFocusSet(Me.Handle, True)
+
+                'screenshot opslaan naar bestand
+                clsScreenShot1.mtdSave(clsScreenshot.enmActieSoort.encSaveToFile)
+            Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+            End Try
+        End If
+    End Sub
+
+    Private Sub mnuScreenShotSelectAppToClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotSelectAppToClipboard.Click
+        Dim frmScrAppSelect1 As New frmScrAppSelect
+        Dim RectangleApp1 As Rectangle
+        Dim clsScreenShot1 As New clsScreenShot
+
+        If frmScrAppSelect1.ShowDialog() = DialogResult.OK Then
+            Try
+                'rectangle genereren vanuit geselecteerde applicatie
+                RectangleApp1 = frmScrAppSelect1.prpRectangleGet
+
+                Thread.Sleep(250)
+
+                'screenshot van rectangle maken
+                clsScreenShot1.mtdScreenshotPartGet(RectangleApp1)
+
+                Thread.Sleep(250)
+
+                'focus instellen op huidige form
+                clsMtdWindow.mtdWindowFocusSet(Me.Handle, True)
+
+                'screenshot opslaan naar klembord
+                clsScreenShot1.mtdSave(clsScreenshot.enmActieSoort.encSaveToClipboard)
+            Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+            End Try
+        End If
+
+    End Sub
+
+    Private Sub mnuScreenShotSelectAppToMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotSelectAppToMail.Click
+        Dim frmScrAppSelect1 As New frmScrAppSelect
+        Dim RectangleApp1 As Rectangle
+        Dim clsScreenShot1 As New clsScreenShot
+
+        If frmScrAppSelect1.ShowDialog() = DialogResult.OK Then
+            Try
+                'rectangle genereren vanuit geselecteerde applicatie
+                RectangleApp1 = frmScrAppSelect1.prpRectangleGet
+
+                Thread.Sleep(250)
+
+                'screenshot van rectangle maken
+                clsScreenShot1.mtdScreenshotPartGet(RectangleApp1)
+
+                Thread.Sleep(250)
+
+                'focus instellen op huidige form
+                clsMtdWindow.mtdWindowFocusSet(Me.Handle, True)
+
+                'screenshot versturen per mail
+                clsScreenShot1.mtdSave(clsScreenshot.enmActieSoort.encSaveToFendaVel)
+            Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+            End Try
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Every WM_HOTKEY sent to this window, whatever its hotkey id, starts a region capture to the
+    ''' clipboard. The base WndProc is still called afterwards, so default message handling
+    ''' continues.
+    ''' </summary>
+    Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
+        Const WM_HOTKEY As Int32 = &H312
+
+        If (m.Msg = WM_HOTKEY) Then
+            ' Passing Nothing as the event args is fine here, because the handler does not read
+            ' them.
+            mnuScreenshotSelectPartToClipboard_Click(Me, Nothing)
+        End If
+
+        MyBase.WndProc(m)
+    End Sub
+
+    Private Sub mnuScreenShotTotalTimedClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotTotalTimedClipboard.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            ' This blocks the UI thread for the full 10 seconds promised by the menu text. Tray
+            ' menu clicks and hotkey messages wait in the queue until the capture has run.
+            Threading.Thread.Sleep(10000)
+
+            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToClipboard)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+#End Region
+
+End Class
