@@ -210,7 +210,7 @@ Public Class clsMtdDatabase
         Dim lngRegistryLong As Long
 
         strServerList = mtdSqlServerNamesExraUitRegister()
-        lngRegistryLong = CLng(clsMtdRegistry.mtdRegistryValueGet(clsMtdRegistry.enmBaseRegistryKey.encHklm, _
+        lngRegistryLong = CLng(clsMtdRegistry.mtdRegistryValueGet(clsMtdRegistry.enmBaseRegistryKey.encBaseRegistryKeyLocalMachine, _
             clsMtdConstants.conStringFendaVelPreFolder, _
             "Administraties", _
             "SQLServerNamesExtraOnly", _
@@ -252,7 +252,7 @@ Public Class clsMtdDatabase
 
         strServerList = mtdSqlServerNamesExraUitRegister()
 
-        lngRegistryLong = CLng(clsMtdRegistry.mtdRegistryValueGet(clsMtdRegistry.enmBaseRegistryKey.encHklm, _
+        lngRegistryLong = CLng(clsMtdRegistry.mtdRegistryValueGet(clsMtdRegistry.enmBaseRegistryKey.encBaseRegistryKeyLocalMachine, _
             clsMtdConstants.conStringFendaVelPreFolder, _
             "Administraties", _
             "SQLServerNamesExtraOnly", _
@@ -286,7 +286,7 @@ Public Class clsMtdDatabase
         Dim strServerName As String
         Dim strReturn As String
 
-        strFromRegistry = clsMtdRegistry.mtdRegistryValueGet(clsMtdRegistry.enmBaseRegistryKey.encHklm, _
+        strFromRegistry = clsMtdRegistry.mtdRegistryValueGet(clsMtdRegistry.enmBaseRegistryKey.encBaseRegistryKeyLocalMachine, _
                     clsMtdConstants.conStringFendaVelPreFolder, _
                     "Administraties", _
                     "SQLServerNamesExtra", _

@@ -32,7 +32,7 @@ Public Class clsMtdFolder
 
         ' Als er helemaal geen value is meegegeven, dan kan deze inspanning zonder resultaat blijven.
         If parRegistryKey <> "" Then
-            strFolderName = clsMtdRegistry.mtdRegistryValueGet(clsMtdRegistry.enmBaseRegistryKey.encBaseRegistryKeyCurrentUserSoftware, parRegistryPreFolder, parRegistryFolder, parRegistryKey, "")
+            strFolderName = clsMtdRegistry.mtdRegistryValueGet(clsMtdRegistry.enmBaseRegistryKey.encBaseRegistryKeyCurrentUser, parRegistryPreFolder, parRegistryFolder, parRegistryKey, "")
             If strFolderName <> "" Then
                 strFolderName = clsMtdStringNet.mtdStringCharEndWith(strFolderName, "\")
                 If mtdFolderExist(strFolderName) Then

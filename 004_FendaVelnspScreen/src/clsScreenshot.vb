@@ -115,7 +115,7 @@ Public Class clsScreenshot
         ' The last used folder is read from the local machine key. If it is missing, c:\ is used
         ' instead.
         Dim parSavepath As String = clsMtdRegistry.mtdRegistryValueGet( _
-            clsMtdRegistry.enmBaseRegistryKey.enumBaseLocalMachine, _
+            clsMtdRegistry.enmBaseRegistryKey.encBaseRegistryKeyLocalMachine, _
             "Software\FendaVel", _
             "Folder", _
             "ScreenShotSaveFolder", _
@@ -138,7 +138,7 @@ Public Class clsScreenshot
             parFileInfo = New System.IO.FileInfo(parSaveFileDialog.FileName)
             ' The folder is stored before the save, so it is remembered even when the save fails.
             clsMtdRegistry.mtdRegistryValueSet( _
-                clsMtdRegistry.enmBaseRegistryKey.enumBaseLocalMachine, _
+                clsMtdRegistry.enmBaseRegistryKey.encBaseRegistryKeyLocalMachine, _
                 "Software\FendaVel", _
                 "Folder", _
                 "ScreenShotSaveFolder", _

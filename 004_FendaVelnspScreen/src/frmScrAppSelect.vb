@@ -60,4 +60,10 @@ Public Class frmScrAppSelect
         ' A double-click acts the same as the screenshot button.
         btnTakeScreenshot_Click(Me, e)
     End Sub
+
+    Private Sub btnTakeScreenshot_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTakeScreenshot.Click
+        ' Rechthoek van het hoofdvenster van de gekozen applicatie
+        varRectangle = clsMtdWindow.mtdWindowRectangleGet(CType(lstApps.SelectedItem, System.Diagnostics.Process).MainWindowHandle)
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+    End Sub
 End Class

@@ -58,6 +58,15 @@ Public Class frmScrSelectPart
         pbScreen.Invalidate()
     End Sub
 
+    Private Sub pbScreen_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' While a selection is being drawn, the second corner follows the mouse.
+        If Not varBusyDrawing Then Return
+        varX2 = e.X
+        varY2 = e.Y
+        varDesktopSelectedRectangle = New Rectangle(Math.Min(varX1, varX2), Math.Min(varY1, varY2), Math.Abs(varX1 - varX2), Math.Abs(varY1 - varY2))
+        pbScreen.Invalidate()
+    End Sub
+
     Private Sub pbScreen_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pbScreen.MouseUp
         Dim varRectangle As Rectangle
         ' A MouseUp only counts after a MouseDown on this form started a selection; otherwise
