@@ -5,7 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 
 need=()
-for pkg in mono-complete xvfb xauth gcc make libx11-dev libsqlite3-0; do
+for pkg in mono-complete xvfb xauth openbox trayer gcc make libx11-dev libsqlite3-0; do
     dpkg -s "$pkg" >/dev/null 2>&1 || need+=("$pkg")
 done
 if [ ${#need[@]} -gt 0 ]; then
