@@ -49,8 +49,8 @@ Public Class clsScreenshot
         Dim parMessage As New DorteTia.VB6Library.VB6MAPIMessages
         'File toevoeg pad bepalen
         Dim parTmpLocatie As String = _
-            Environment.GetEnvironmentVariable("TEMP") & _
-            "\FendaVelScr.jpg"
+            System.IO.Path.Combine(Environment.GetEnvironmentVariable("TEMP"), _
+            "FendaVelScr.jpg")
         'File toevoeg object aanmaken
         Dim parTmpFile As New System.IO.FileInfo(parTmpLocatie)
 

@@ -30,6 +30,8 @@ Public Class frmScrMain
 
 
     Private Sub mtdScrNew()
+        ' Sneltoets Print Screen (VK_SNAPSHOT, zonder modifiers) op dit venster; WndProc vangt WM_HOTKEY op.
+        RegisterHotKey(Me.Handle, 1, 0, &H2C)
     End Sub
 #End Region
 
@@ -223,6 +225,30 @@ Public Class frmScrMain
             Threading.Thread.Sleep(10000)
 
             clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToClipboard)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+
+    Private Sub mnuScreenShotTotalTimedFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotTotalTimedFile.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            Threading.Thread.Sleep(10000)
+
+            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFile)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
+        End Try
+    End Sub
+
+    Private Sub mnuScreenShotTotalTimedMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotTotalTimedMail.Click
+        Dim clsScreenshotMonitor1 As New clsScreenshot
+
+        Try
+            Threading.Thread.Sleep(10000)
+
+            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFendaVel)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
