@@ -8,7 +8,9 @@ export TEMP="${TEMP:-/tmp}"
 exe=004_FendaVelnspScreen/src/bin/Debug/FendaVelnspScreen.exe
 if [ -n "${DISPLAY:-}" ]; then exec mono "$exe" "$@"; fi
 exec xvfb-run -a -s "-screen 0 1024x768x24" bash -c '
-    openbox >/dev/null 2>&1 &
+    # openbox without its default key bindings: they take the Print key, the hotkey of the program
+    rc=$(mktemp --suffix=.xml); echo "<openbox_config xmlns=\"http://openbox.org/3.4/rc\"/>" >"$rc"
+    openbox --config-file "$rc" >/dev/null 2>&1 &
     trayer --edge bottom --align right --widthtype pixel --width 120 --height 32 >/dev/null 2>&1 &
     sleep 1
     exec mono "$0" "$@"' "$exe" "$@"

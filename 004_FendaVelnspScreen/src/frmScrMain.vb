@@ -36,8 +36,10 @@ Public Class frmScrMain
 #End Region
 
 #Region "Events"
-    Private Sub frmScrMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' The form must stay hidden. Only the tray icon is shown to the user.
+    Private Sub frmScrMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load, MyBase.Activated
+        ' The form must stay hidden. Only the tray icon is shown to the user. Load comes before the
+        ' form is shown (where Minimized does not hide it, as under X11), so it is hidden again
+        ' once Activated.
         Me.Visible = False
         Me.notifyFendaVel.Visible = True
     End Sub
