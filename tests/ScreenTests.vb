@@ -322,12 +322,8 @@ Public Class ScreenTests
                End Sub)
     End Sub
 
-    ''' <summary>
-    ''' Application.Run ends with the main form. (Mono's NotifyIcon does not join the form's
-    ''' components, so the icon leaves the tray with the process, not with the form.)
-    ''' </summary>
     <Fact>
-    Public Sub AfsluitenEndsTheProgram()
+    Public Sub AfsluitenRemovesTheTrayIconAndEndsTheProgram()
         mtdSta(Sub()
                    Dim frm As New frmScrMain
                    Dim blnIconShown As Boolean
@@ -343,6 +339,7 @@ Public Class ScreenTests
                    End Using
                    Assert.True(blnIconShown)
                    Assert.True(frm.IsDisposed)
+                   Assert.False(CBool(mtdMember(ntf, "systray_active")))
                End Sub)
     End Sub
 

@@ -47,6 +47,9 @@ Public Class frmScrMain
     Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
         ' Closing disposes the components container, which holds the tray icon, so the icon is
         ' removed too.
+        ' Mono's NotifyIcon does not join the container, so it is disposed here itself (else it
+        ' stays in the tray, and its finalizer fails at the program's end).
+        Me.notifyFendaVel.Dispose()
         Me.Close()
     End Sub
 
