@@ -507,17 +507,16 @@ Public Class clsMtdRegistry
                 strRegistryKey = lstrKey
                 intPointer = clsMtdConv.mtdConvToInteger(clsMtdStringNet.mtdStringWordsDeleteLeading(strRegistryKey, parRegistryBaseKey))
                 If intPointer > 0 And intPointer <= parEntriesMax Then
-                    ' Values are appended in the order GetValueNames returns them. The numeric
-                    ' suffix only decides whether a value is kept, not where it goes; with
+                    ' Each value goes to the place its numeric suffix names, since GetValueNames
+                    ' need not return them in that order (Mono's registry does not); with
                     ' parEntriesMax 5, a value whose suffix is 6 is left out.
-                    intPointer = UBound(lstrValues) + 1
-                    ReDim Preserve lstrValues(intPointer)
+                    If intPointer > UBound(lstrValues) Then ReDim Preserve lstrValues(intPointer)
                     ' Values come back as stored. No lowercasing happens on this side.
                     lstrValues(intPointer) = bseRegistrykey2.GetValue(strRegistryKey, "").ToString
                 End If
             Next
 
-            Return lstrValues
+            Return clsMtdArray.mtdArrayEmptyRemove(lstrValues)
 
         Catch
             ' Any failure gives the same shape as a missing list: one empty slot.
