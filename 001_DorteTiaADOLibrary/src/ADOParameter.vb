@@ -72,13 +72,13 @@ Public Class ADOParameter
             Type = ADOHelpers.FromProviderDataType(par2.DbType, ADOLibraryKind.OleDb, par2.Size, Me.Command.ADOConnection)
             ' Attributes is assigned, not OR-ed. Nullable is the only flag this constructor
             ' can set.
-            If par2.IsNullable Then Attributes = ADOParameterAttributeEnum.adParamNullable
+            If par2.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
 
         ElseIf TypeOf par Is OdbcParameter Then
             Dim par2 As OdbcParameter = CType(par, OdbcParameter)
             NumericScale = par2.Scale
             Precision = par2.Precision
-            If par2.IsNullable Then Attributes = ADOParameterAttributeEnum.adParamNullable
+            If par2.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
             Type = ADOHelpers.FromProviderDataType(par2.DbType, ADOLibraryKind.Odbc, par2.Size, Me.Command.ADOConnection)
 
         ElseIf TypeOf par Is SqlParameter Then
@@ -86,14 +86,14 @@ Public Class ADOParameter
             NumericScale = par2.Scale
             Precision = par2.Precision
             Type = ADOHelpers.FromProviderDataType(par2.SqlDbType, ADOLibraryKind.SqlClient, par2.Size, Me.Command.ADOConnection)
-            If par2.IsNullable Then Attributes = ADOParameterAttributeEnum.adParamNullable
+            If par2.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
 
         ElseIf TypeOf par Is OracleParameter Then
             ' The Oracle branch copies no Scale or Precision, so NumericScale and Precision
             ' stay zero.
             Dim par2 As OracleParameter = CType(par, OracleParameter)
             Type = ADOHelpers.FromProviderDataType(par2.OracleType, ADOLibraryKind.OracleClient, par2.Size, Me.Command.ADOConnection)
-            If par2.IsNullable Then Attributes = ADOParameterAttributeEnum.adParamNullable
+            If par2.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
 
         End If
     End Sub

@@ -663,7 +663,7 @@ Partial Public Class ADORecordset
             tokens(i) = m(i).Value
         Next i
         ' now start to convert filter expression
-        Dim token$, columnName$, colonna As ADOField, expr As String
+        Dim token As String, columnName As String, colonna As ADOField, expr As String
         For i As Integer = 0 To tokens.Length - 1
             token = tokens(i)
             If ADOHelpers.IsAnyOf(token, "=", "<>") AndAlso i > 0 AndAlso i + 1 < tokens.Length Then

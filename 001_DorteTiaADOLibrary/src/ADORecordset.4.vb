@@ -416,7 +416,7 @@ Partial Public Class ADORecordset
       End If
       ' Set bits in the field attributes
       field.Attributes = ADOHelpers.EvalStandaloneFieldAttributes(adoType, field.Attributes)
-      column.AllowDBNull = (field.Attributes And (ADOFieldAttributesEnum.adFldIsNullable Or ADOFieldAttributesEnum.adFldMayBeNull)) <> 0
+      column.AllowDBNull = (field.Attributes And (ADOFieldAttributeEnum.adFldIsNullable Or ADOFieldAttributeEnum.adFldMayBeNull)) <> 0
     Next
 
     ' Eventually remembers the new Table

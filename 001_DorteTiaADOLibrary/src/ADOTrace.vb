@@ -15,7 +15,8 @@ Public Class ADOTrace
 
 		Dim text As String
 		text = String.Format(message, args)
-
+		EmitPendingNewline()
+		EmitString(text)
 	End Sub
 
 	''' <summary>Writes the tracing information for the specified method.</summary>
@@ -42,7 +43,7 @@ Public Class ADOTrace
 		Dim calledMethod As MethodBase, callerMethod As MethodBase
 		' Skipping this routine's own frame leaves frame 0 as the public Trace wrapper, frame
 		' 1 as the traced member and frame 2 as the code that called that member.
-		Dim stackTrace As New System.Diagnostics.StackTrace(1)
+		Dim stackTrace As New System.Diagnostics.StackTrace(1 + FrameOffset)
 		Dim callerFrame As System.Diagnostics.StackFrame = stackTrace.GetFrame(1)
 		callerMethod = callerFrame.GetMethod()
 		Dim calledFrame As System.Diagnostics.StackFrame = stackTrace.GetFrame(2)
@@ -59,7 +60,7 @@ Public Class ADOTrace
 		Dim hasReturnValue As Boolean
 
 		' Tracing is switched off while names and arguments are built, so any tracing they
-		' trigger is ignored; it is switched back on at the end.
+		' trigger is ignored; it is switched back on before the line is written.
 		Enabled = False
 
 		' get the name of the object, the method name, and the arguments
@@ -97,6 +98,7 @@ Public Class ADOTrace
 			hasReturnValue = False
 		End If
 
+		Enabled = True
 		EmitPendingNewline()
 		EmitString(buf.ToString, hasReturnValue)
 
@@ -108,8 +110,6 @@ Public Class ADOTrace
 			PendingObject = Nothing
 			PendingMethod = Nothing
 		End If
-
-		Enabled = True
 	End Sub
 
 	Private Shared Sub EmitString(ByVal text As String, Optional ByVal suppressNewLine As Boolean = False)
@@ -118,6 +118,7 @@ Public Class ADOTrace
 		If Not suppressNewLine Then
 			text &= vbCrLf
 		End If
+		Trace.Write(text)
 
 	End Sub
 
@@ -220,6 +221,19 @@ Public Class ADOTrace
 
 		Return buf.ToString()
 	End Function
+
+	' Frames between TraceCore's caller and the traced member, beyond the public Trace wrapper.
+	Private Shared FrameOffset As Integer
+
+	''' <summary>Traces for a member that calls through a helper of its own (one frame more).</summary>
+	Friend Shared Sub TraceMember(ByVal obj As Object, ByVal returnValue As Object, ByVal args() As Object)
+		FrameOffset = 1
+		Try
+			TraceCore(obj, returnValue, args)
+		Finally
+			FrameOffset = 0
+		End Try
+	End Sub
 
 	'==== code for handling the delayed output of return values =================================
 

@@ -442,13 +442,13 @@ Public Class VB6DataCombo
         End If
     End Sub
 
-    Public Event Click As VB6ByrefShortEventHandler Implements IVB6Control.Click
+    Public Event Click As VB6ByrefShortEventHandler
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
         MyBase.OnClick(e)
         Dim mouseArea As Short = GetMouseArea()
         VB6ByrefShortEventDispatcher.Raise(Me, "Click", mouseArea)
     End Sub
-    Public Event DblClick As VB6ByrefShortEventHandler Implements IVB6Control.DblClick
+    Public Event DblClick As VB6ByrefShortEventHandler
     Protected Overrides Sub OnDoubleClick(ByVal e As EventArgs)
         MyBase.OnDoubleClick(e)
         Dim mouseArea As Short = GetMouseArea()
@@ -518,7 +518,7 @@ Public Class VB6DataCombo
         End Set
     End Property
 
-    Public Event Change As VB6EventHandler Implements IVB6Control.Change
+    Public Event Change As VB6EventHandler
     Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
         MyBase.OnTextChanged(e)
         ' Every text change marks the data changed, including the text that selection copies
@@ -818,7 +818,7 @@ Public Class VB6DataCombo
     End Sub
 
     <Browsable(False), DefaultValue(GetType(MousePointerConstants), "0")> _
-    Public Property MousePointer() As MousePointerConstants Implements IVB6Control.MousePointer
+    Public Property MousePointer() As MousePointerConstants
         Get
             Return m_MousePointer
         End Get
@@ -831,7 +831,7 @@ Public Class VB6DataCombo
 
 
     <VB6BinaryPropertyAttribute(VB6BinaryFormat.StdPicture), DefaultValueAttribute(GetType(System.Drawing.Icon), Nothing), Browsable(False)> _
-    Public Property MouseIcon() As System.Drawing.Icon Implements IVB6Control.MouseIcon
+    Public Property MouseIcon() As System.Drawing.Icon
         Get
             Return m_MouseIcon
         End Get
@@ -843,7 +843,7 @@ Public Class VB6DataCombo
     Private m_MouseIcon As System.Drawing.Icon
 
     <Category("Help"), Localizable(True), DefaultValue(0)> _
-    Public Property HelpContextID() As Integer Implements IVB6Control.HelpContextID
+    Public Property HelpContextID() As Integer
         Get
             Return m_HelpContextID
         End Get
@@ -854,7 +854,7 @@ Public Class VB6DataCombo
     Private m_HelpContextID As Integer
 
     <Localizable(True), DefaultValue(0), Category("Help")> _
-    Public Property WhatsThisHelpID() As Integer Implements IVB6Control.WhatsThisHelpID
+    Public Property WhatsThisHelpID() As Integer
         Get
             Return m_WhatsThisHelpID
         End Get
@@ -864,7 +864,7 @@ Public Class VB6DataCombo
     End Property
     Private m_WhatsThisHelpID As Integer
 
-    Public Sub ShowWhatsThis() Implements IVB6Control.ShowWhatsThis
+    Public Sub ShowWhatsThis()
         VB6Utils.ShowWhatsThisHelp(Me, App6.HelpFile, Me.Handle, HelpContextID, WhatsThisHelpID)
     End Sub
 
@@ -878,7 +878,7 @@ Public Class VB6DataCombo
     'VB6Library.IVB6DragDropSource Methods                          *
     '***************************************************************
     <DefaultValueAttribute(GetType(VBRUN.OLEDragConstants), "0"), Category("Behavior"), Localizable(True)> _
-    Public Property OLEDragMode() As VBRUN.OLEDragConstants Implements IVB6DragDropSource.OLEDragMode
+    Public Property OLEDragMode() As VBRUN.OLEDragConstants
         Get
             Return m_OLEDragMode
         End Get
@@ -888,12 +888,12 @@ Public Class VB6DataCombo
     End Property
     Private m_OLEDragMode As VBRUN.OLEDragConstants = VBRUN.OLEDragConstants.VbOLEDragManual
 
-    Public Event OLEStartDrag As VB6OLEStartDragEventHandler Implements IVB6DragDropSource.OLEStartDrag
+    Public Event OLEStartDrag As VB6OLEStartDragEventHandler
     Public Event OLECompleteDrag As VB6OLECompleteDragEventHandler
-    Public Event OLEDragOver As VB6OLEDragOverEventHandler Implements IVB6DragDropSource.OLEDragOver
+    Public Event OLEDragOver As VB6OLEDragOverEventHandler
     Public Event OLEGiveFeedback As VB6OLEGiveFeedbackEventHandler
-    Public Event OLEDragDrop As VB6OLEDragDropEventHandler Implements IVB6DragDropSource.OLEDragDrop
-    Public Event OLESetData As VB6OLESetDataEventHandler Implements IVB6DragDropSource.OLESetData
+    Public Event OLEDragDrop As VB6OLEDragDropEventHandler
+    Public Event OLESetData As VB6OLESetDataEventHandler
 
     Public Sub OLEDrag()
         VB6Utils.StartOLEDragDrop(Me, Nothing)

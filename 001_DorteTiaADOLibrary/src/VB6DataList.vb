@@ -144,9 +144,9 @@ Public Class VB6DataList
     End Sub
 
     'the Click event
-    Public Shadows Event Click As VB6EventHandler Implements IVB6Control.Click
+    Public Shadows Event Click As VB6EventHandler
     'the DblClick event
-    Public Shadows Event DblClick As VB6EventHandler Implements IVB6Control.DblClick
+    Public Shadows Event DblClick As VB6EventHandler
     Protected Overloads Overrides Sub OnMouseDoubleClick(ByVal e As System.Windows.Forms.MouseEventArgs)
         ' The hit test turns the click height into a row. With TopIndex 5, ItemHeight 13 and e.Y
         ' 30, the row is 5 + 30 \ 13 = 7. DblClick is raised only if that row exists, so
@@ -882,7 +882,7 @@ Public Class VB6DataList
     '
     <Browsable(False)> _
       <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-      Public Property ToolTipText() As String Implements IVB6Control.ToolTipText
+      Public Property ToolTipText() As String
         Get
             Return VB6Utils.GetTooltip(Me)
         End Get
@@ -900,7 +900,7 @@ Public Class VB6DataList
     '
     <Category("Appearance"), Browsable(False), DefaultValue(False)> _
       <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-      Public Overloads Property RightToLeft() As Boolean Implements IVB6Control.RightToLeft
+      Public Overloads Property RightToLeft() As Boolean
         Get
             Return VB6Utils.GetRightToLeft(Me)
         End Get
@@ -916,7 +916,7 @@ Public Class VB6DataList
     <Browsable(False)> _
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
     <Obsolete("The Object property isn't supported. This replacement property returns a reference to the control itself.")> _
-    Public ReadOnly Property [Object]() As Object Implements IVB6Control.Object
+    Public ReadOnly Property [Object]() As Object
         Get
             Return Me
         End Get
@@ -1010,31 +1010,25 @@ Public Class VB6DataList
     Private m_OLEDragMode As VBRUN.OLEDragConstants = VBRUN.OLEDragConstants.vbOLEDragManual
 
     'the OLEStartDrag event
-    Public Event OLEStartDrag As VB6OLEStartDragEventHandler _
-      Implements IVB6Control.OLEStartDrag
+    Public Event OLEStartDrag As VB6OLEStartDragEventHandler
 
     'the OLECompleteDrag event
-    Public Event OLECompleteDrag As VB6OLECompleteDragEventHandler _
-      Implements IVB6Control.OLECompleteDrag
+    Public Event OLECompleteDrag As VB6OLECompleteDragEventHandler
 
     'the OLEDragOver event
-    Public Event OLEDragOver As VB6OLEDragOverEventHandler _
-      Implements IVB6Control.OLEDragOver
+    Public Event OLEDragOver As VB6OLEDragOverEventHandler
 
     'the OLEGiveFeedback event
-    Public Event OLEGiveFeedback As VB6OLEGiveFeedbackEventHandler _
-      Implements IVB6Control.OLEGiveFeedback
+    Public Event OLEGiveFeedback As VB6OLEGiveFeedbackEventHandler
 
     'the OLEDragDrop event
-    Public Event OLEDragDrop As VB6OLEDragDropEventHandler _
-      Implements IVB6Control.OLEDragDrop
+    Public Event OLEDragDrop As VB6OLEDragDropEventHandler
 
     'the OLESetData event
-    Public Event OLESetData As VB6OLESetDataEventHandler _
-      Implements IVB6Control.OLESetData
+    Public Event OLESetData As VB6OLESetDataEventHandler
 
     'explicitly start a drag-and-drop operation
-    Public Sub OLEDrag() Implements IVB6Control.OLEDrag
+    Public Sub OLEDrag()
         VB6Utils.StartOLEDragDrop(Me, Nothing)
     End Sub
 
