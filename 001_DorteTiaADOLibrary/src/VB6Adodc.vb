@@ -269,6 +269,14 @@ Partial Public Class VB6Adodc
             ' Assigning moves the WithEvents handlers to the new object. The previous Recordset is
             ' not closed here.
             m_Recordset = Value
+            ' An open Recordset from outside gets the bound controls, buttons and DataSourceOpen
+            ' that CreateTheRecordset gives its own.
+            If IgnoreRecordsetEvents OrElse Value Is Nothing OrElse Value.State = 0 Then Exit Property
+            For Each ctrl As IVB6BoundControl In BoundControls
+                Value.AddBoundControl(ctrl)
+            Next
+            Recordset_MoveComplete(ADOEventReasonEnum.adRsnMove, Nothing, ADOEventStatusEnum.adStatusOK, Value)
+            OnDataSourceOpen()
         End Set
     End Property
 

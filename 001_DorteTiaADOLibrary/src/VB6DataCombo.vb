@@ -236,7 +236,7 @@ Public Class VB6DataCombo
             ' bound value; otherwise it is the text as typed. Setting it goes through
             ' BoundValue, which selects the matching item or clears the selection.
             If FindMatchingItem(Me.Text, True) >= 0 Then
-                Return ADOHelpers.FixNullString(BoundValue)
+                Return ADOHelpers.FixNullString(Convert.ToString(BoundValue))
             Else
                 Return Me.Text
             End If
@@ -351,7 +351,9 @@ Public Class VB6DataCombo
 
         ' The pending flag is cleared only once the list is actually being rebuilt.
         RefillPending = False
+        Clearing = True
         Me.Items.Clear()
+        Clearing = False
         Dim eof As Boolean
         If VB6DataList.RecordsetMoveFirst(rs, eof) Then
             ' Rows are read from a read-only clone, and the loop moves only r2's cursor, never
@@ -378,8 +380,10 @@ Public Class VB6DataCombo
     ''' </summary>
     Public Overrides Sub Refresh()
         MyBase.Refresh()
-        Refill()
+        ' On Mono, Items.Clear calls Refresh: the list that Refill is clearing is not refilled.
+        If Not Clearing Then Refill()
     End Sub
+    Private Clearing As Boolean
 
 
     <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
@@ -771,7 +775,7 @@ Public Class VB6DataCombo
             ' Values are compared as lowercase strings, and the first equal item is selected.
             ' When nothing matches, the selection is cleared, and that also empties Text
             ' through OnSelectedIndexChanged.
-            Dim s As String = ADOHelpers.FixNullString(value).ToLower
+            Dim s As String = ADOHelpers.FixNullString(Convert.ToString(value)).ToLower
             For i As Integer = 0 To Me.Items.Count - 1
                 If GetDataListItem(i).BoundValue.ToString.ToLower = s Then
                     SelectedIndex = i

@@ -317,7 +317,7 @@ Public Class VB6DataList
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
     Public Property BoundText() As String
         Get
-            Return ADOHelpers.FixNullString(Me.BoundValue)
+            Return ADOHelpers.FixNullString(Convert.ToString(Me.BoundValue))
         End Get
         Set(ByVal Value As String)
             Me.BoundValue = Value
@@ -337,7 +337,7 @@ Public Class VB6DataList
         End Get
         Set(ByVal value As Object)
             'normalize the value for a case-insensitive comparison
-            Dim newValue As String = ADOHelpers.FixNullString(value).ToLower()
+            Dim newValue As String = ADOHelpers.FixNullString(Convert.ToString(value)).ToLower()
             'find the item with this boundvalue and select it
             For i As Integer = 0 To Me.Items.Count - 1
                 ' Both sides are lowercased, so "ABC" selects an item whose bound value is "abc".

@@ -1,0 +1,343 @@
+Imports DorteTia.ADOLibrary
+Imports DorteTia.ADOLibrary.Events
+Imports DorteTia.VB6Library
+Imports DorteTia.VB6Library.Events
+Imports Xunit
+
+' The data controls of 001 (VB6Adodc, VB6DataCombo, VB6DataList, VB6BindingCollection,
+' VB6DataEnvironment, the event dispatchers) on a form shown in Xvfb, over in-memory recordsets.
+' Handlers that could let a message box open set fCancelDisplay/cancel, so no run waits on one.
+Public Class ControlsTests
+    Implements IDisposable
+
+    Private ReadOnly varForm As New Form() With {.Width = 420, .Height = 320}
+
+    Public Sub New()
+        ADOConfig.LibraryKind = ADOLibraryKind.SqlClient
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        varForm.Dispose()
+    End Sub
+
+    ' A table of customers in memory: ID 1..3 with the names given.
+    Private Shared Function mtdKlanten(ParamArray parNamen() As String) As ADORecordset
+        Dim rs As New ADORecordset()
+        rs.Fields.Append("ID", ADODataTypeEnum.adInteger)
+        rs.Fields.Append("Naam", ADODataTypeEnum.adVarWChar, 50)
+        rs.Open()
+        For i As Integer = 0 To parNamen.Length - 1
+            rs.AddNew()
+            rs.Fields("ID").Value = i + 1
+            rs.Fields("Naam").Value = parNamen(i)
+            rs.Update()
+        Next
+        rs.MoveFirst()
+        Return rs
+    End Function
+
+    ' Orders that point at a customer (KlantID), one a row.
+    Private Shared Function mtdOrders(ParamArray parKlanten() As Integer) As ADORecordset
+        Dim rs As New ADORecordset()
+        rs.Fields.Append("KlantID", ADODataTypeEnum.adInteger)
+        rs.Open()
+        For Each k As Integer In parKlanten
+            rs.AddNew()
+            rs.Fields("KlantID").Value = k
+            rs.Update()
+        Next
+        rs.MoveFirst()
+        Return rs
+    End Function
+
+    Private Sub mtdShow(ParamArray parControls() As Control)
+        varForm.Controls.AddRange(parControls)
+        varForm.Show()
+        Application.DoEvents()
+    End Sub
+
+    ' Moves the focus as a user's click or Tab does, so Leave runs.
+    Private Shared Sub mtdFocus(ByVal parControl As Control)
+        parControl.Focus()
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function mtdButton(ByVal parAdodc As VB6Adodc, ByVal parText As String) As Button
+        Return parAdodc.Controls.OfType(Of Button)().Single(Function(b) b.Text = parText)
+    End Function
+
+    ' Job 1: the four buttons move through the records, BOFAction keeps Previous on the first,
+    ' EOFAction adDoAddNew adds a record past the last, and the Adodc raises the recordset's events.
+    <Fact>
+    Public Sub AdodcButtonsMoveThroughTheRecords()
+        Dim rs As ADORecordset = mtdKlanten("Anna", "Bert", "Bas")
+        Dim dc As New VB6Adodc() With {.Name = "Adodc1", .EOFAction = MSAdodcLib.EOFActionEnum.adDoAddNew}
+        Dim lstEvents As New List(Of String)
+        AddHandler dc.WillMove, Sub(r, ByRef s, p) lstEvents.Add("WillMove " & r.ToString())
+        AddHandler dc.MoveComplete, Sub(r, e, ByRef s, p) lstEvents.Add("MoveComplete " & r.ToString())
+        AddHandler dc.EndOfRecordset, Sub(ByRef m, ByRef s, p) lstEvents.Add("EndOfRecordset")
+        AddHandler dc.WillChangeRecord, Sub(r, c, ByRef s, p) lstEvents.Add("WillChangeRecord " & r.ToString())
+        mtdShow(dc)
+        dc.Recordset = rs
+        Assert.True(mtdButton(dc, ">").Enabled)
+
+        mtdButton(dc, ">").PerformClick()
+        Assert.Equal("Bert", rs.Fields("Naam").Value)
+        mtdButton(dc, ">|").PerformClick()
+        Assert.Equal("Bas", rs.Fields("Naam").Value)
+        mtdButton(dc, "|<").PerformClick()
+        mtdButton(dc, "<").PerformClick()
+        Assert.Equal("Anna", rs.Fields("Naam").Value)
+        Assert.False(rs.BOF)
+        Assert.Contains("WillMove adRsnMoveNext", lstEvents)
+        Assert.Contains("MoveComplete adRsnMoveLast", lstEvents)
+        Assert.Contains("EndOfRecordset", lstEvents)
+
+        mtdButton(dc, ">|").PerformClick()
+        mtdButton(dc, ">").PerformClick()
+        Assert.Equal(4, rs.RecordCount)
+        Assert.Equal(ADOEditModeEnum.adEditAdd, rs.EditMode)
+        Assert.Contains("WillChangeRecord adRsnAddNew", lstEvents)
+    End Sub
+
+    ' Job 1: a move that a WillMove handler cancels raises Error; fCancelDisplay keeps the message
+    ' box away and the record stays where it was.
+    <Fact>
+    Public Sub AdodcErrorEventCanCancelTheMessage()
+        Dim rs As ADORecordset = mtdKlanten("Anna", "Bert")
+        Dim dc As New VB6Adodc()
+        Dim strError As String = Nothing
+        AddHandler dc.WillMove, Sub(r, ByRef s, p) s = ADOEventStatusEnum.adStatusCancel
+        AddHandler dc.Error, Sub(n, ByRef d, sc, src, hf, hc, ByRef c)
+                                 strError = d
+                                 c = True
+                             End Sub
+        mtdShow(dc)
+        dc.Recordset = rs
+        mtdButton(dc, ">").PerformClick()
+        Assert.NotNull(strError)
+        Assert.Equal("Anna", rs.Fields("Naam").Value)
+    End Sub
+
+    ' A TextBox of a migrated form bound through DataSource and DataField: loaded from its data
+    ' source, marked changed on every edit, written back when the focus leaves it.
+    Private Class BoundTextBox
+        Inherits TextBox
+        Implements IVB6BoundControl
+
+        Private varDataSource As Object
+        Private varRealDataSource As IVB6DataSource
+        Private varDataField As String = ""
+
+        Public Property DataChanged As Boolean Implements IVB6BoundControl.DataChanged
+        Public Property DataFormat As New VB6StdDataFormat() Implements IVB6BoundControl.DataFormat
+        Public Property DataMember As String = "" Implements IVB6BoundControl.DataMember
+        Public Property DataFormatValues As String = "" Implements IVB6BoundControl.DataFormatValues
+
+        Public Property DataField As String Implements IVB6BoundControl.DataField
+            Get
+                Return varDataField
+            End Get
+            Set(ByVal value As String)
+                varDataField = value
+                VB6Utils.SetDataField(Me)
+            End Set
+        End Property
+
+        Public Property DataSource As Object Implements IVB6BoundControl.DataSource
+            Get
+                Return varDataSource
+            End Get
+            Set(ByVal value As Object)
+                varDataSource = value
+                VB6Utils.SetRealDataSource(Me, varRealDataSource, value, DataMember)
+            End Set
+        End Property
+
+        Public Property RealDataSource As IVB6DataSource Implements IVB6BoundControl.RealDataSource
+            Get
+                Return varRealDataSource
+            End Get
+            Set(ByVal value As IVB6DataSource)
+                varRealDataSource = value
+            End Set
+        End Property
+
+        Public Property BoundValue As Object Implements IVB6BoundControl.BoundValue
+            Get
+                Return Text
+            End Get
+            Set(ByVal value As Object)
+                Text = If(value Is Nothing OrElse TypeOf value Is DBNull, "", value.ToString())
+            End Set
+        End Property
+
+        Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
+            MyBase.OnTextChanged(e)
+            DataChanged = True
+        End Sub
+
+        Protected Overrides Sub OnLeave(ByVal e As EventArgs)
+            MyBase.OnLeave(e)
+            If varRealDataSource IsNot Nothing Then varRealDataSource.UpdateDataSource(Me)
+        End Sub
+    End Class
+
+    ' Job 2: TextBoxes bound to the Adodc show the current record on every move; an edit is
+    ' written back when the user leaves the box for a navigation button, before the move.
+    <Fact>
+    Public Sub BoundTextBoxesFollowTheAdodc()
+        Dim rs As ADORecordset = mtdKlanten("Anna", "Bert", "Bas")
+        Dim dc As New VB6Adodc()
+        Dim txtNaam As New BoundTextBox() With {.Top = 40}
+        Dim txtID As New BoundTextBox() With {.Top = 70}
+        mtdShow(dc, txtNaam, txtID)
+        txtNaam.DataSource = dc : txtNaam.DataField = "Naam"
+        txtID.DataSource = dc : txtID.DataField = "ID"
+        dc.Recordset = rs
+        Assert.Equal("Anna|1", txtNaam.Text & "|" & txtID.Text)
+        Assert.False(txtNaam.DataChanged)
+
+        mtdButton(dc, ">").PerformClick()
+        Assert.Equal("Bert|2", txtNaam.Text & "|" & txtID.Text)
+
+        mtdFocus(txtNaam)
+        txtNaam.Text = "Berta"
+        Assert.True(txtNaam.DataChanged)
+        mtdFocus(mtdButton(dc, ">"))
+        mtdButton(dc, ">").PerformClick()
+        Assert.Equal("Bas", txtNaam.Text)
+        Assert.False(txtNaam.DataChanged)
+        rs.MovePrevious()
+        Assert.Equal("Berta", rs.Fields("Naam").Value)
+        Assert.Equal("Berta", txtNaam.Text)
+    End Sub
+
+    ' A DataCombo that the test types into, key by key, as the user would.
+    Private Class TypedDataCombo
+        Inherits VB6DataCombo
+
+        Public Sub mtdType(ByVal parText As String)
+            For Each c As Char In parText
+                OnKeyPress(New KeyPressEventArgs(c))
+                OnKeyUp(New KeyEventArgs(Keys.A))
+            Next
+        End Sub
+    End Class
+
+    ' Job 3: RowSource/ListField/BoundColumn fill the list, the bound field selects its item on
+    ' every move, a choice is written back on Leave, MatchEntry finds as you type, Locked allows no
+    ' typing, and Refresh refills once (on Mono, Items.Clear itself calls Refresh).
+    <Fact>
+    Public Sub DataComboLooksUpAndBindsTheChosenValue()
+        Dim rsKlanten As ADORecordset = mtdKlanten("Anna", "Bert", "Bas")
+        Dim rsOrders As ADORecordset = mtdOrders(2, 1)
+        Dim dc As New VB6Adodc()
+        Dim cbo As New TypedDataCombo()
+        Dim txtAnder As New TextBox() With {.Top = 120}
+        mtdShow(dc, cbo, txtAnder)
+        cbo.Move(150, 600, 2400)
+        cbo.RowSource = rsKlanten : cbo.ListField = "Naam" : cbo.BoundColumn = "ID"
+        Assert.Equal(3, cbo.Items.Count)
+        cbo.DataSource = dc : cbo.DataField = "KlantID"
+        dc.Recordset = rsOrders
+        Assert.Equal("Bert|2", cbo.Text & "|" & cbo.BoundText)
+        rsOrders.MoveNext()
+        Assert.Equal("Anna|1", cbo.Text & "|" & cbo.BoundText)
+
+        mtdFocus(cbo)
+        cbo.SelectedIndex = 2
+        Assert.True(cbo.DataChanged)
+        mtdFocus(txtAnder)
+        Assert.Equal(3, rsOrders.Fields("KlantID").Value)
+        Assert.False(cbo.DataChanged)
+
+        cbo.MatchEntry = MSDataListLib.MatchEntryConstants.VbDlcExtendedMatching
+        cbo.mtdType("b")
+        Assert.Equal("Bert", cbo.Text)
+        cbo.mtdType("a")
+        Assert.Equal("Bas", cbo.Text)
+
+        cbo.Locked = True
+        Assert.Equal(ComboBoxStyle.DropDownList, cbo.DropDownStyle)
+        cbo.Locked = False
+        cbo.Style = MSDataListLib.StyleConstants.VbDlcSimpleCombo
+        Assert.Equal(ComboBoxStyle.Simple, cbo.DropDownStyle)
+
+        rsKlanten.AddNew() : rsKlanten.Fields("ID").Value = 4 : rsKlanten.Fields("Naam").Value = "Carl" : rsKlanten.Update()
+        cbo.Refresh()
+        Assert.Equal(4, cbo.Items.Count)
+    End Sub
+
+    ' Job 4: the DataList fills the same way; with nothing selected BoundText is ""; the bound
+    ' field selects on every move and a new selection is written back on Leave.
+    <Fact>
+    Public Sub DataListSelectsAndBindsTheChosenValue()
+        Dim rsKlanten As ADORecordset = mtdKlanten("Anna", "Bert", "Bas")
+        Dim rsOrders As ADORecordset = mtdOrders(2, 1)
+        Dim dc As New VB6Adodc()
+        Dim lst As New VB6DataList()
+        Dim txtAnder As New TextBox() With {.Top = 200}
+        mtdShow(dc, lst, txtAnder)
+        lst.Move(150, 600, 2400, 1200)
+        lst.RowSource = rsKlanten : lst.ListField = "Naam" : lst.BoundColumn = "ID"
+        Assert.Equal(3, lst.Items.Count)
+        Assert.Equal(-1, lst.SelectedIndex)
+        Assert.Equal("", lst.BoundText)
+
+        lst.DataSource = dc : lst.DataField = "KlantID"
+        dc.Recordset = rsOrders
+        Assert.Equal("Bert|2", lst.Text & "|" & lst.BoundText)
+        mtdButton(dc, ">").PerformClick()
+        Assert.Equal("Anna|1", lst.Text & "|" & lst.BoundText)
+
+        mtdFocus(lst)
+        lst.BoundText = "3"
+        Assert.Equal("Bas", lst.Text)
+        mtdFocus(txtAnder)
+        Assert.Equal(3, rsOrders.Fields("KlantID").Value)
+    End Sub
+
+    ' An object whose properties a BindingCollection binds.
+    Public Class Klant
+        Public Property Naam As String
+        Public Property Nummer As Integer
+    End Class
+
+    ' Job 5: a BindingCollection binds a TextBox's Text and an object's properties to fields:
+    ' loaded on Add and on every move, written back before a move, found by key, removed; a field
+    ' that is not there raises Error.
+    <Fact>
+    Public Sub BindingCollectionLoadsOnMoveAndWritesBack()
+        Dim rs As ADORecordset = mtdKlanten("Anna", "Bert")
+        Dim txtNaam As New TextBox()
+        Dim objKlant As New Klant()
+        mtdShow(txtNaam)
+        Dim bc As New VB6BindingCollection()
+        bc.DataSource = rs
+        bc.Add(txtNaam, "Text", "Naam", Nothing, "naam")
+        bc.Add(objKlant, "Nummer", "ID", Nothing, "nummer")
+        Assert.Equal("Anna|1", txtNaam.Text & "|" & objKlant.Nummer)
+        Assert.Same(objKlant, bc("nummer").Object)
+
+        txtNaam.Text = "Anneke"
+        rs.MoveNext()
+        Assert.Equal("Bert|2", txtNaam.Text & "|" & objKlant.Nummer)
+        rs.MovePrevious()
+        Assert.Equal("Anneke", txtNaam.Text)
+
+        bc.Remove("naam")
+        Assert.Equal(1, bc.Count)
+        rs.MoveNext()
+        Assert.Equal("Anneke", txtNaam.Text)
+
+        Dim intError As Integer = 0
+        AddHandler bc.Error, Sub(n, d, b, ByRef c)
+                                 intError = n
+                                 c = True
+                             End Sub
+        bc.Add(objKlant, "Naam", "Bestaatniet")
+        Assert.NotEqual(0, intError)
+    End Sub
+
+End Class
