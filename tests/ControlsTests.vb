@@ -340,4 +340,88 @@ Public Class ControlsTests
         Assert.NotEqual(0, intError)
     End Sub
 
+    ' Job 7: an Adodc of a control array (Adodc1_2) whose events a form handles by index: each
+    ' dispatcher's EventHandler, hooked to the event, calls the array handler with the index, and
+    ' what the handler sets ByRef comes back (a cancelled move, a hidden error message). With
+    ' index -1 the plain handler is called.
+    <Fact>
+    Public Sub DispatchersCallTheArrayHandlerWithTheIndex()
+        Dim rs As ADORecordset = mtdKlanten("Anna", "Bert")
+        Dim dc As New VB6Adodc() With {.Name = "Adodc1_2"}
+        Dim lstSeen As New List(Of String)
+        Dim blnCancel As Boolean = False
+        Dim dWillMove As New VB6WillChangeRecordsetEventDispatcher()
+        dWillMove.Interceptor = New VB6EventInterceptor(dWillMove, New VB6WillChangeRecordsetEventDispatcher.ArrayEventHandler(
+            Sub(ByRef i As Short, r As ADOEventReasonEnum, ByRef s As ADOEventStatusEnum, p As ADORecordset)
+                lstSeen.Add(i & " WillMove")
+                If blnCancel Then s = ADOEventStatusEnum.adStatusCancel
+            End Sub), VB6Utils.GetControlIndex(dc))
+        AddHandler dc.WillMove, AddressOf dWillMove.EventHandler
+        Dim dMove As New VB6RecordsetChangeCompleteEventDispatcher()
+        dMove.Interceptor = New VB6EventInterceptor(dMove, New VB6RecordsetChangeCompleteEventDispatcher.ArrayEventHandler(
+            Sub(ByRef i As Short, r As ADOEventReasonEnum, e As ADOError, ByRef s As ADOEventStatusEnum, p As ADORecordset) lstSeen.Add(i & " MoveComplete")), VB6Utils.GetControlIndex(dc))
+        AddHandler dc.MoveComplete, AddressOf dMove.EventHandler
+        Dim dEnd As New VB6EndOfRecordsetEventDispatcher()
+        dEnd.Interceptor = New VB6EventInterceptor(dEnd, New VB6EndOfRecordsetEventDispatcher.ArrayEventHandler(
+            Sub(ByRef i As Short, ByRef m As Boolean, ByRef s As ADOEventStatusEnum, p As ADORecordset) lstSeen.Add(i & " EndOfRecordset")), VB6Utils.GetControlIndex(dc))
+        AddHandler dc.EndOfRecordset, AddressOf dEnd.EventHandler
+        Dim dError As New VB6AdoDataErrorEventDispatcher()
+        dError.Interceptor = New VB6EventInterceptor(dError, New VB6AdoDataErrorEventDispatcher.ArrayEventHandler(
+            Sub(ByRef i As Short, n As Integer, ByRef d As String, sc As Integer, src As String, hf As String, hc As Integer, ByRef c As Boolean)
+                lstSeen.Add(i & " Error")
+                c = True
+            End Sub), VB6Utils.GetControlIndex(dc))
+        AddHandler dc.Error, AddressOf dError.EventHandler
+        mtdShow(dc)
+        dc.Recordset = rs
+        mtdButton(dc, ">").PerformClick()
+        mtdButton(dc, ">").PerformClick()
+        Assert.Equal("Bert", rs.Fields("Naam").Value)
+        Assert.Contains("2 WillMove", lstSeen)
+        Assert.Contains("2 MoveComplete", lstSeen)
+        Assert.Contains("2 EndOfRecordset", lstSeen)
+        blnCancel = True
+        mtdButton(dc, "|<").PerformClick()
+        Assert.Equal("Bert", rs.Fields("Naam").Value)
+        Assert.Contains("2 Error", lstSeen)
+
+        ' The ByRef values that the form's handler sets come back to the one who raised the event.
+        Dim strDescription As String = "fout", blnCancelDisplay As Boolean = False
+        dError.Interceptor = New VB6EventInterceptor(dError, New VB6AdoDataErrorEventHandler(
+            Sub(n As Integer, ByRef d As String, sc As Integer, src As String, hf As String, hc As Integer, ByRef c As Boolean)
+                d = "anders"
+                c = True
+            End Sub), -1)
+        dError.EventHandler(1, strDescription, 1, "", "", 0, blnCancelDisplay)
+        Assert.Equal("anders|True", strDescription & "|" & blnCancelDisplay)
+        Dim objFields As Object = Nothing, enmStatus As ADOEventStatusEnum = ADOEventStatusEnum.adStatusOK
+        Dim dWillField As New VB6WillChangeFieldEventDispatcher()
+        dWillField.Interceptor = New VB6EventInterceptor(dWillField, New VB6WillChangeFieldEventDispatcher.ArrayEventHandler(
+            Sub(ByRef i As Short, c As Integer, ByRef f As Object, ByRef s As ADOEventStatusEnum, p As ADORecordset)
+                f = i
+                s = ADOEventStatusEnum.adStatusCancel
+            End Sub), 3)
+        dWillField.EventHandler(1, objFields, enmStatus, rs)
+        Assert.Equal("3|adStatusCancel", objFields & "|" & enmStatus.ToString())
+        objFields = Nothing
+        Dim dFieldDone As New VB6FieldChangeCompleteEventDispatcher()
+        dFieldDone.Interceptor = New VB6EventInterceptor(dFieldDone, New VB6FieldChangeCompleteEventHandler(
+            Sub(c As Integer, ByRef f As Object, e As ADOError, ByRef s As ADOEventStatusEnum, p As ADORecordset)
+                f = "velden"
+                s = ADOEventStatusEnum.adStatusUnwantedEvent
+            End Sub), -1)
+        dFieldDone.EventHandler(1, objFields, Nothing, enmStatus, rs)
+        Assert.Equal("velden|adStatusUnwantedEvent", objFields & "|" & enmStatus.ToString())
+        Dim dRecord As New VB6WillChangeRecordEventDispatcher()
+        dRecord.Interceptor = New VB6EventInterceptor(dRecord, New VB6WillChangeRecordEventDispatcher.ArrayEventHandler(
+            Sub(ByRef i As Short, r As ADOEventReasonEnum, c As Integer, ByRef s As ADOEventStatusEnum, p As ADORecordset) s = CType(i, ADOEventStatusEnum)), 4)
+        dRecord.EventHandler(ADOEventReasonEnum.adRsnUpdate, 1, enmStatus, rs)
+        Assert.Equal(ADOEventStatusEnum.adStatusCancel, enmStatus)
+        Dim dRecordDone As New VB6RecordChangeCompleteEventDispatcher()
+        dRecordDone.Interceptor = New VB6EventInterceptor(dRecordDone, New VB6RecordChangeCompleteEventDispatcher.ArrayEventHandler(
+            Sub(ByRef i As Short, r As ADOEventReasonEnum, c As Integer, e As ADOError, ByRef s As ADOEventStatusEnum, p As ADORecordset) s = CType(i, ADOEventStatusEnum)), 1)
+        dRecordDone.EventHandler(ADOEventReasonEnum.adRsnUpdate, 1, Nothing, enmStatus, rs)
+        Assert.Equal(ADOEventStatusEnum.adStatusOK, enmStatus)
+    End Sub
+
 End Class

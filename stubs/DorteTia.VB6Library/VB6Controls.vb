@@ -111,24 +111,15 @@ Namespace DorteTia.VB6Library
         ''' <summary>
         ''' Raises the event of that name on the sender: every handler of its backing field is
         ''' invoked with the arguments, and values that a handler sets through ByRef parameters are
-        ''' left in args. A control in a control array passes its index first.
+        ''' left in args. The handler of a control in a control array is its event dispatcher's
+        ''' EventHandler, whose interceptor adds the index.
         ''' </summary>
         Public Shared Sub DispatchEvent(ByVal sender As Object, ByVal eventName As String, ByVal ParamArray args As Object())
             If sender Is Nothing Then Return
             Dim handler As [Delegate] = GetEventDelegate(sender, eventName)
             If handler Is Nothing Then Return
-            Dim index As Short = -1
-            If TypeOf sender Is Control Then index = GetControlIndex(CType(sender, Control))
             For Each d As [Delegate] In handler.GetInvocationList()
-                If index < 0 Then
-                    d.DynamicInvoke(args)
-                Else
-                    Dim all(args.Length) As Object
-                    all(0) = index
-                    Array.Copy(args, 0, all, 1, args.Length)
-                    d.DynamicInvoke(all)
-                    Array.Copy(all, 1, args, 0, args.Length)
-                End If
+                d.DynamicInvoke(args)
             Next
         End Sub
 

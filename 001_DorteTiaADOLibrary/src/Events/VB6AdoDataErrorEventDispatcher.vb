@@ -59,6 +59,7 @@ Public Class VB6AdoDataErrorEventDispatcher
                 HelpContext,
                 fCancelDisplay)
         End If
+        args(1) = Description
         args(6) = fCancelDisplay ' update modified argument
     End Sub
 

@@ -49,6 +49,7 @@ Public Class VB6FieldChangeCompleteEventDispatcher
                 pRecordset)
         End If
         ' A handler's change to adStatus reaches the caller only through this slot.
+        args(1) = Fields
         args(3) = adStatus ' update modified argument
     End Sub
 

@@ -44,6 +44,7 @@ Public Class VB6WillChangeFieldEventDispatcher
                 adStatus,
                 pRecordset)
         End If
+        args(1) = Fields
         args(2) = adStatus ' update modified argument
     End Sub
 
