@@ -8,10 +8,8 @@ Imports System.Runtime.InteropServices
 ''' gateway's clsGWKlant instance, so names and parameter lists must match the gateway's exactly. A
 ''' mismatch only shows when that member is called.
 ''' </summary>
-<Guid("486B981C-E3E4-42bb-A19B-813646210DC8"),
- ComClass("486B981C-E3E4-42bb-A19B-813646210DC8",
-          "3A9B3F57-0542-4855-8E45-55E71CF0F632"),
- ClassInterface(ClassInterfaceType.None)>
+<ComClass("486B981C-E3E4-42bb-A19B-813646210DC8",
+          "3A9B3F57-0542-4855-8E45-55E71CF0F632")>
 Public Class clsGWKlant
 
     ''' <summary>

@@ -5,7 +5,6 @@ Option Strict On
 
 Imports System.Reflection
 
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
 <Microsoft.VisualBasic.ComClass("1DC7F20F-D9EA-401E-96F0-A529FF1C0504", "7749D7E7-3799-4364-A766-085C61EF3DA9")>
 Public Class clsGWayFacturen
 	Public Function mtdGWayFactuurRead(ByVal parVanRelatieCode As Integer, ByVal parTotRelatieCode As Integer, ByVal parEindDatum As Date) As Boolean

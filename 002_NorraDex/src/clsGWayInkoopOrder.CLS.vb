@@ -4,11 +4,9 @@ Option Strict On
 Imports System.Reflection
 
 ''' <summary>
-''' The Guid matches the ComClass class ID; changing either breaks clients registered against it.
+''' The first ComClass GUID is the class ID; changing it breaks clients registered against it.
 ''' </summary>
-<System.Runtime.InteropServices.Guid("8EF6379E-7973-4e90-A05F-0DEAF2CE1E35")> _
 <Microsoft.VisualBasic.ComClass("8EF6379E-7973-4e90-A05F-0DEAF2CE1E35", "9E45C48D-3802-4152-A4EA-56BB104FED53")> _
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
 Public Class clsGWayInkoopOrder
 
 #Region "Variables"
