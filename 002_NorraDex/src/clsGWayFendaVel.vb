@@ -186,7 +186,7 @@ Public Class clsGWayFendaVel
         Try
             ' A zero pointer is mapped to Missing.Value, so the gateway sees that argument as
             ' omitted rather than as an empty value.
-            mtdGWayJpRegelToevoegenV612(parGrootboekNummer, parOmschrijving, parDebetBedrag, parCreditBedrag, IIf(parFactuurNummerID = 0, System.Reflection.Missing.Value, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(parFactuurNummerID)), IIf(KostenPlaatsenID = 0, System.Reflection.Missing.Value, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(KostenPlaatsenID)))
+            mtdGWayJpRegelToevoegenV612(parGrootboekNummer, parOmschrijving, parDebetBedrag, parCreditBedrag, If(parFactuurNummerID = 0, System.Reflection.Missing.Value, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(parFactuurNummerID)), If(KostenPlaatsenID = 0, System.Reflection.Missing.Value, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(KostenPlaatsenID)))
         Catch ex As Exception
             Throw ex.InnerException
         End Try

@@ -1,6 +1,7 @@
-' Example of NorraDex: installs the FendaVel stand-in for this run (HKLM\SOFTWARE\FendaVel\v<N>
-' \InstallDir, the FendaVel folder beside this program), opens an administration, makes a journal
-' entry, reads it back by its ID and removes the key again. Run with MONO_IOMAP=all (see README).
+' Example of NorraDex: installs the FendaVel stand-in for this run (HKLM\SOFTWARE\FendaVel\v99
+' \InstallDir naming the FendaVelProgram folder beside this program), opens an administration,
+' makes a journal entry, reads it back by its ID and removes the key again. Run with
+' MONO_IOMAP=all (see README).
 Imports Microsoft.Win32
 Imports NorraDex
 
@@ -9,7 +10,7 @@ Module modVoorbeeld
 
     Sub Main()
         Dim varSleutel As RegistryKey = Registry.LocalMachine.CreateSubKey(conSleutel)
-        varSleutel.SetValue("InstallDir", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FendaVel"))
+        varSleutel.SetValue("InstallDir", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FendaVelProgram"))
         varSleutel.Close()
         Try
             Dim varAdmiFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "NorraDexExample")
@@ -36,6 +37,7 @@ Module modVoorbeeld
                                   varFendaVel.mtdGWayVerkoopFactuurVervalDatumGet("F2024-001"))
                 varFendaVel.mtdGWayAdmiSluiten()
             End Using
+            IO.Directory.Delete(varAdmiFolder)
         Finally
             Registry.LocalMachine.DeleteSubKeyTree(conSleutel)
             Using varFendaVelSleutel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\FendaVel", True)
