@@ -69,7 +69,7 @@ Public Class NorraDexTests
     Private Function mtdVerkoopPost(parGw As clsGWayFendaVel) As Integer
         parGw.mtdGWayJpAanmakenB(#3/1/2024#, 1800, "V-1", "Verkoop 1", 30)
         parGw.mtdGWayJpRegelToevoegenV616(1300, "Debiteur", 121D, 0D, enmGWayRelatieSoort.encGWayRSKlant, 7, "F-1")
-        parGw.mtdGWayJpRegelToevoegenV616(8000, "Omzet", 0D, 100D, enmGWayRelatieSoort.encGWayRSKlant, 7, "F-1")
+        parGw.mtdGWayJpRegelToevoegenV750(8000, "Omzet", 0D, 100D, enmGWayBtwID.encGWayBtwIDHoog)
         parGw.mtdGWayJpRegelToevoegenV750(1500, "Btw", 0D, 21D, enmGWayBtwID.encGWayBtwIDHoog)
         Return parGw.mtdGWayJpSluitenMetID()
     End Function
@@ -371,6 +371,7 @@ Public Class NorraDexTests
             Dim varPdf As String = Text.Encoding.ASCII.GetString(varGw.mtdGWayPdfFactuurBytes("F-1"))
             Assert.StartsWith("%PDF-", varPdf)
             Assert.Contains("(Factuur F-1)", varPdf)
+            Assert.Contains("(Totaal  121.00)", varPdf)
             Dim varBestand As String = Path.Combine(varFolder, "F-1.pdf")
             varGw.mtdGWayPdfFactuurOpslaan("F-1", varBestand, False)
             Assert.Equal(varPdf, File.ReadAllText(varBestand, Text.Encoding.ASCII))

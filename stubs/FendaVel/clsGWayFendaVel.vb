@@ -269,8 +269,8 @@ Public Class clsGWayFendaVel
             varRegels.Add("Aan " & varAdmi.varKlanten(varFactuur.varRelatieCode).prpNaam)
             varRegels.Add("Vervaldatum " & mtdGWayVerkoopFactuurVervalDatumGet(parFactuurNummer).ToString("dd-MM-yyyy"))
         End If
-        For Each varRegel As clsGWayJournaalRegel In varFactuur.varRegels
-            varRegels.Add(String.Format(CultureInfo.InvariantCulture, "{0}  {1:0.00}", varRegel.varOmschrijving, varRegel.varDebet - varRegel.varCredit))
+        For Each varRegel As clsGWayJournaalRegel In varFactuur.varPosten.SelectMany(Function(p) p.varRegels).Except(varFactuur.varRegels)
+            varRegels.Add(String.Format(CultureInfo.InvariantCulture, "{0}  {1:0.00}", varRegel.varOmschrijving, varRegel.varCredit - varRegel.varDebet))
         Next
         varRegels.Add(String.Format(CultureInfo.InvariantCulture, "Totaal  {0:0.00}", varFactuur.varRegels.Sum(Function(r) r.varDebet - r.varCredit)))
         Return mtdPdf(varRegels)

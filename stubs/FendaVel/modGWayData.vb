@@ -257,8 +257,9 @@ Friend Class clsAdministratie
     End Function
 
     ''' <summary>
-    ''' Invoices are the journal lines that carry an invoice number, grouped by relation kind and
-    ''' number; the invoice date is that of the first journal post that books it.
+    ''' Invoices are the journal lines that carry an invoice number (the open item on the relation),
+    ''' grouped by relation kind and number; the invoice date is that of the first journal post
+    ''' that books it, and the other lines of its posts are what it charges.
     ''' </summary>
     Friend Function mtdFacturen() As List(Of clsFactuur)
         Dim varFacturen As New List(Of clsFactuur)
@@ -271,6 +272,7 @@ Friend Class clsAdministratie
                         varFacturen.Add(varFactuur)
                     End If
                     varFactuur.varRegels.Add(varRegel)
+                    If Not varFactuur.varPosten.Contains(varPost) Then varFactuur.varPosten.Add(varPost)
                 End If
             Next
         Next
@@ -328,4 +330,5 @@ Friend Class clsFactuur
     Friend varDatum As Date
     Friend varBetalingsTermijn As Object
     Friend varRegels As New List(Of clsGWayJournaalRegel)
+    Friend varPosten As New List(Of clsGWayJournaalPost)
 End Class
