@@ -414,6 +414,8 @@ Partial Public Class ADORecordset
             row("NumericPrecision") = fld.Precision
             row("NumericScale") = fld.NumericScale
             row("DataType") = ADOHelpers.NetTypeFromAdoFieldType(fld.m_Type)
+            ' With no provider, the type kept is the ADO type itself.
+            row("ProviderType") = fld.m_Type
             row("IsLong") = (fld.Attributes And ADOFieldAttributeEnum.adFldLong) <> 0
             row("AllowDBNull") = (fld.Attributes And ADOFieldAttributeEnum.adFldIsNullable) <> 0
             ' IsReadOnly is the inverse of the updatable attribute. IsUnique and IsKey both come

@@ -160,6 +160,9 @@ Partial Public Class ADORecordset
 
       ' Just set the informational properties
       SavedDestination = fileName
+      m_CursorLocation = ADOCursorLocationEnum.adUseClient
+      m_CursorType = ADOCursorTypeEnum.adOpenStatic
+      m_LockType = ADOLockTypeEnum.adLockBatchOptimistic
 
       ' Done
       Exit Sub
@@ -421,6 +424,8 @@ Partial Public Class ADORecordset
 
     ' Eventually remembers the new Table
     m_DataTable = table
+    ' The new table has no rows, so the recordset opens at both BOF and EOF.
+    m_BOF = True : m_EOF = True
 
     ' Remove any possible constraint
     RemoveDataTableConstraints()

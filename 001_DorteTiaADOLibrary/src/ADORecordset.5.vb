@@ -224,6 +224,13 @@ Partial Public Class ADORecordset
         copy.SetRowIndex(0)
         copy.Filter = 0 : copy.Sort = ""
         copy.m_Fields = Nothing
+        ' A stand-alone recordset keeps its column definitions only in its fields, so the
+        ' copy's new fields take them over.
+        If Standalone Then
+            For Each fld As ADOField In copy.Fields
+                fld.CopyDefinition(Fields(fld.Index))
+            Next
+        End If
         ' Properties are copied into a fresh collection so later changes on either recordset do
         ' not reach the other.
         copy.m_Properties = New ADOProperties(copy, True)

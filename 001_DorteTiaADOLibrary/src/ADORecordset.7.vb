@@ -37,6 +37,15 @@ Partial Public Class ADORecordset
         Public Sub ToRecordset(ByVal rs As ADORecordset)
             rs.DataTable = DataTable
             rs.SchemaTable = SchemaTable
+            ' A schema saved from a stand-alone recordset (built by GetSchemaTableStandalone)
+            ' holds ADO types and no provider's: the recordset is stand-alone again and its
+            ' fields take their definitions from it.
+            If SchemaTable.Columns.Contains("SchemaMapping Unsorted Index") Then
+                rs.Standalone = True
+                For Each fld As ADOField In rs.Fields
+                    fld.CopyDefinition(SchemaTable.Rows(fld.Index))
+                Next
+            End If
             rs.Filter = ToVB6VariantType(Filter)
             rs.Sort = Sort
         End Sub
@@ -469,20 +478,44 @@ Public Class ADOStream
         Stream.SetLength(Stream.Position)
     End Sub
 
+    ' numChars: -1 (adReadAll) reads to the end, -2 (adReadLine) up to the line separator,
+    ' which is passed over but not returned, any other count that many characters. Only what
+    ' is returned or passed over is consumed.
     Public Function ReadText(Optional ByVal numChars As Integer = -1) As String
         CheckIsOpen()
+        Dim start As Long = Stream.Position
         Dim b As Byte() = DirectCast(Read(-1), Byte())
         Dim res As String = New System.Text.UTF8Encoding().GetString(b)
+        Dim used As String = res
+        If numChars = -2 Then
+            Dim i As Integer = res.IndexOf(LineSeparatorText)
+            If i >= 0 Then used = res.Substring(0, i + LineSeparatorText.Length) : res = res.Substring(0, i)
+        ElseIf numChars >= 0 AndAlso numChars < res.Length Then
+            res = res.Substring(0, numChars) : used = res
+        End If
+        Stream.Position = start + New System.Text.UTF8Encoding().GetByteCount(used)
         Return res
     End Function
     Public Sub SkipLine()
-
+        ReadText(-2)
     End Sub
     Public Sub WriteText(ByVal data As String, Optional ByVal options As ADOStreamWriteEnum = ADOStreamWriteEnum.adWriteChar)
         CheckIsOpen()
+        ' adWriteLine ends the text with the line separator.
+        If options = ADOStreamWriteEnum.adWriteLine Then data &= LineSeparatorText
         Dim b As Byte() = New System.Text.UTF8Encoding().GetBytes(data)
         Write(b)
     End Sub
+
+    Private ReadOnly Property LineSeparatorText As String
+        Get
+            Select Case m_LineSeparator
+                Case ADOLineSeparatorEnum.adLF : Return vbLf
+                Case ADOLineSeparatorEnum.adCR : Return vbCr
+                Case Else : Return vbCrLf
+            End Select
+        End Get
+    End Property
 
     Public Shared Widening Operator CType(ByVal var As VB6Variant) As ADOStream
         Return VB6Variant.ConvertToType(Of ADOStream)(var)

@@ -157,16 +157,16 @@ Public Class ADOTrace
 				Return (String.Format("{0}.Parameters(""{1}"")", GetObjectName(param.Command), param.Name))
 			Case "ADOProperty"
 				Dim prop As ADOProperty = DirectCast(obj, ADOProperty)
-				Return (String.Format("{0}.Properties(""{1}"")", GetObjectID(prop.Parent.Parent), prop.Name))
+				Return (String.Format("{0}.Properties(""{1}"")", GetObjectName(prop.Parent.Parent), prop.Name))
 			Case "ADOFields"
 				Dim fields As ADOFields = DirectCast(obj, ADOFields)
-				Return GetObjectID(fields.Recordset) & ".Fields"
+				Return GetObjectName(fields.Recordset) & ".Fields"
 			Case "ADOParameters"
 				Dim params As ADOParameters = DirectCast(obj, ADOParameters)
-				Return GetObjectID(params.Command) & ".Parameters"
+				Return GetObjectName(params.Command) & ".Parameters"
 			Case "ADOProperties"
 				Dim props As ADOProperties = DirectCast(obj, ADOProperties)
-				Return GetObjectID(props.Parent) & ".Properties"
+				Return GetObjectName(props.Parent) & ".Properties"
 			Case "Int16", "Int32", "Single", "Double", "Decimal"
 				Return obj.ToString()
 			Case "String"
