@@ -385,7 +385,7 @@ Partial Public Class ADORecordset
     ''' schema rows by name works in both modes. ColumnOrdinal is the position in Fields.
     ''' </summary>
     Private Function GetSchemaTableStandalone(dataTable As DataTable) As DataTable
-        Dim result As New DataTable
+        Dim result As New DataTable("SchemaTable")   ' named like a reader's schema table, as XML persistence needs
 
         result.Columns.Add("ColumnName", GetType(String))
         result.Columns.Add("ColumnOrdinal", GetType(Integer))
