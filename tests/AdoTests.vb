@@ -249,6 +249,13 @@ Public Class AdoTests
             "WillChangeRecord adRsnUpdate", "WillChangeField 1", "FieldChangeComplete", "RecordChangeComplete",
             "WillMove adRsnMoveLast", "MoveComplete",
             "WillMove adRsnMoveNext", "EndOfRecordset", "MoveComplete"}, log.ToArray())
+
+        ' Both field events get the fields themselves, also when Update sets several.
+        Dim willFields As Object() = Nothing
+        AddHandler rs.WillChangeField, Sub(n, fields, ByRef status, r) willFields = CType(fields, Object())
+        rs.MoveFirst()
+        rs.Update(New Object() {"Name", "Price"}, New Object() {"Both", 2D})
+        Assert.Equal("Price", CType(willFields(1), ADOField).Name)
     End Sub
 
     <Fact>

@@ -241,7 +241,7 @@ Partial Public Class ADORecordset
         copy.ActiveCommandIsTemporary = False : copy.ActiveConnectionSetToNothing = False
         copy.BufferPositions = Nothing : copy.EditInProgress = False
         copy.IgnoreMoveEvents = False : copy.SavedDestination = Nothing
-        copy.m_BoundControls.Clear() : copy.BindingManager = Nothing
+        copy.m_BoundControls = New List(Of IVB6BoundControl)() : copy.BindingManager = Nothing
         If m_ActiveCommand IsNot Nothing Then
             m_DataAdapter = ADOHelpers.CreateDataAdapter(copy.m_ActiveCommand)
         End If

@@ -757,7 +757,7 @@ Partial Public Class ADORecordset
         For fieldIndex = 0 To fieldCount - 1
             fields2(fieldIndex) = Me.Fields(fieldIndexes(fieldIndex))
         Next fieldIndex
-        OnWillChangeField(fieldCount, fieldNames, status, Me)
+        OnWillChangeField(fieldCount, fields2, status, Me)
 
         Me.EditInProgress = True
 

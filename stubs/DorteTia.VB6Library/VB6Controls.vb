@@ -103,7 +103,8 @@ Namespace DorteTia.VB6Library
 
     Public NotInheritable Class VB6Utils
 
-        Private Shared ReadOnly varToolTip As New ToolTip()
+        ' Made on first use, so code that only binds data needs no display.
+        Private Shared varToolTip As ToolTip
         Private Shared ReadOnly varRecordsetSources As New ConditionalWeakTable(Of Object, VB6RecordsetDataSource)
 
 #Region "Events"
@@ -221,10 +222,12 @@ Namespace DorteTia.VB6Library
         End Function
 
         Public Shared Function GetTooltip(ByVal ctrl As Control) As String
+            If varToolTip Is Nothing Then Return ""
             Return If(varToolTip.GetToolTip(ctrl), "")
         End Function
 
         Public Shared Sub SetTooltip(ByVal ctrl As Control, ByVal text As String)
+            If varToolTip Is Nothing Then varToolTip = New ToolTip()
             varToolTip.SetToolTip(ctrl, text)
         End Sub
 
