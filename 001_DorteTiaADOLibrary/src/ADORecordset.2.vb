@@ -385,7 +385,7 @@ Partial Public Class ADORecordset
     ''' schema rows by name works in both modes. ColumnOrdinal is the position in Fields.
     ''' </summary>
     Private Function GetSchemaTableStandalone(dataTable As DataTable) As DataTable
-        Dim result As New DataTable
+        Dim result As New DataTable("SchemaTable")   ' named like a reader's schema table, as XML persistence needs
 
         result.Columns.Add("ColumnName", GetType(String))
         result.Columns.Add("ColumnOrdinal", GetType(Integer))
@@ -414,6 +414,8 @@ Partial Public Class ADORecordset
             row("NumericPrecision") = fld.Precision
             row("NumericScale") = fld.NumericScale
             row("DataType") = ADOHelpers.NetTypeFromAdoFieldType(fld.m_Type)
+            ' With no provider, the type kept is the ADO type itself.
+            row("ProviderType") = fld.m_Type
             row("IsLong") = (fld.Attributes And ADOFieldAttributeEnum.adFldLong) <> 0
             row("AllowDBNull") = (fld.Attributes And ADOFieldAttributeEnum.adFldIsNullable) <> 0
             ' IsReadOnly is the inverse of the updatable attribute. IsUnique and IsKey both come
