@@ -18,7 +18,40 @@ Public Class ControlsTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         varForm.Dispose()
+        If varDatabase IsNot Nothing Then mtdExecute(conServer, "DROP DATABASE " & varDatabase)
     End Sub
+
+    ' The SQL Server stand-in that build.sh starts (stubs/SqlServer) on SQLSERVER_PORT.
+    Private Shared ReadOnly conServer As String = "Server=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "14330") &
+        ";User ID=sa;Password=" & If(Environment.GetEnvironmentVariable("SQLSERVER_SA_PASSWORD"), "StandIn#1")
+    Private varDatabase As String
+
+    Private Shared Sub mtdExecute(ByVal parConnect As String, ParamArray parSql() As String)
+        Dim cn As New ADOConnection()
+        cn.Open(parConnect)
+        For Each strSql As String In parSql
+            cn.Execute(strSql)
+        Next
+        cn.Close()
+    End Sub
+
+    ' A database of this test with the table Klanten (Anna, Bert, Bas); gives its connection string.
+    Private Function mtdDatabase() As String
+        varDatabase = "ctl" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        mtdExecute(conServer, "CREATE DATABASE " & varDatabase)
+        Dim strConnect As String = conServer & ";Database=" & varDatabase
+        mtdExecute(strConnect, "CREATE TABLE Klanten (ID int PRIMARY KEY, Naam nvarchar(50))",
+                   "INSERT INTO Klanten VALUES (1, 'Anna')", "INSERT INTO Klanten VALUES (2, 'Bert')", "INSERT INTO Klanten VALUES (3, 'Bas')")
+        Return strConnect
+    End Function
+
+    Private Shared Function mtdNaam(ByVal parConnect As String, ByVal parID As Integer) As Object
+        Dim rs As New ADORecordset()
+        rs.CursorLocation = ADOCursorLocationEnum.adUseClient
+        rs.Open("SELECT Naam FROM Klanten WHERE ID = " & parID, parConnect, ADOCursorTypeEnum.adOpenStatic, ADOLockTypeEnum.adLockReadOnly, -1)
+        mtdNaam = rs.Fields("Naam").Value
+        rs.Close()
+    End Function
 
     ' A table of customers in memory: ID 1..3 with the names given.
     Private Shared Function mtdKlanten(ParamArray parNamen() As String) As ADORecordset
@@ -422,6 +455,90 @@ Public Class ControlsTests
             Sub(ByRef i As Short, r As ADOEventReasonEnum, c As Integer, e As ADOError, ByRef s As ADOEventStatusEnum, p As ADORecordset) s = CType(i, ADOEventStatusEnum)), 1)
         dRecordDone.EventHandler(ADOEventReasonEnum.adRsnUpdate, 1, Nothing, enmStatus, rs)
         Assert.Equal(ADOEventStatusEnum.adStatusOK, enmStatus)
+    End Sub
+
+    ' Jobs 1 and 2 on a database: the Adodc opens its RecordSource with its settings when the form
+    ' loads, a bound TextBox shows each record, an edit reaches the table, and after a new
+    ' RecordSource, Refresh opens that one.
+    <Fact>
+    Public Sub AdodcOpensItsRecordSourceAndWritesEditsToTheTable()
+        Dim strConnect As String = mtdDatabase()
+        Dim dc As New VB6Adodc() With {.ConnectionString = strConnect, .RecordSource = "SELECT ID, Naam FROM Klanten ORDER BY ID",
+            .CommandType = ADOCommandTypeEnum.adCmdText, .CursorLocation = ADOCursorLocationEnum.adUseClient, .LockType = ADOLockTypeEnum.adLockOptimistic}
+        AddHandler dc.Error, Sub(n, ByRef d, sc, src, hf, hc, ByRef c) c = True
+        Dim txtNaam As New BoundTextBox() With {.Top = 40}
+        txtNaam.DataSource = dc : txtNaam.DataField = "Naam"
+        mtdShow(dc, txtNaam)
+        Assert.Equal("Anna", txtNaam.Text)
+        mtdButton(dc, ">").PerformClick()
+        Assert.Equal("Bert", txtNaam.Text)
+
+        mtdFocus(txtNaam)
+        txtNaam.Text = "Berend"
+        mtdFocus(mtdButton(dc, ">"))
+        mtdButton(dc, ">").PerformClick()
+        Assert.Equal("Bas", txtNaam.Text)
+        Assert.Equal("Berend", mtdNaam(strConnect, 2))
+
+        dc.RecordSource = "SELECT ID, Naam FROM Klanten WHERE ID = 2"
+        dc.Refresh()
+        Assert.Equal(1, dc.Recordset.RecordCount)
+        Assert.Equal("Berend", txtNaam.Text)
+    End Sub
+
+    ' A data environment as the designer makes one: a connection, commands with parameters and
+    ' the recordset of one of them.
+    Private Class KlantenOmgeving
+        Inherits VB6DataEnvironment
+
+        Public Sub New(ByVal parConnect As String)
+            CreateConnection("Verbinding", parConnect)
+            Dim cmdVanaf As ADOCommand = CreateCommand("KlantenVanaf", "SELECT ID, Naam FROM Klanten WHERE ID >= ? ORDER BY ID", ADOCommandTypeEnum.adCmdText)
+            CreateParameter(cmdVanaf, "vanaf", ADODataTypeEnum.adInteger, ADOParameterDirectionEnum.adParamInput)
+            CreateRecordset("KlantenVanaf", cmdVanaf, ADOCursorLocationEnum.adUseClient, ADOLockTypeEnum.adLockOptimistic)
+            Dim cmdHernoem As ADOCommand = CreateCommand("Hernoem", "UPDATE Klanten SET Naam = ? WHERE ID = ?", ADOCommandTypeEnum.adCmdText)
+            CreateParameter(cmdHernoem, "naam", ADODataTypeEnum.adVarWChar, ADOParameterDirectionEnum.adParamInput, 50)
+            CreateParameter(cmdHernoem, "id", ADODataTypeEnum.adInteger, ADOParameterDirectionEnum.adParamInput)
+        End Sub
+
+        Public Sub KlantenVanaf(ByVal parVanaf As Integer)
+            Commands("KlantenVanaf").Parameters(0).Value = parVanaf
+            ExecuteCommand(Commands("KlantenVanaf"), Connections("Verbinding"), Recordsets("KlantenVanaf"))
+        End Sub
+
+        Public Sub Hernoem(ByVal parNaam As String, ByVal parID As Integer)
+            Commands("Hernoem").Parameters(0).Value = parNaam
+            Commands("Hernoem").Parameters(1).Value = parID
+            ExecuteCommand(Commands("Hernoem"), Connections("Verbinding"))
+        End Sub
+    End Class
+
+    ' Job 6: the data environment runs its commands with their parameters, serves its recordset as
+    ' DataSource + DataMember (and RowSource + RowMember) to the controls, and closes all on Dispose.
+    <Fact>
+    Public Sub DataEnvironmentRunsCommandsAndServesItsRecordsets()
+        Dim strConnect As String = mtdDatabase()
+        Dim de As New KlantenOmgeving(strConnect)
+        de.Hernoem("Berend", 2)
+        de.KlantenVanaf(2)
+        Dim rs As ADORecordset = de.Recordsets("KlantenVanaf")
+        Assert.Equal(2, rs.RecordCount)
+
+        Dim lst As New VB6DataList()
+        Dim txtNaam As New BoundTextBox() With {.Top = 120}
+        mtdShow(lst, txtNaam)
+        lst.RowMember = "KlantenVanaf" : lst.RowSource = de : lst.ListField = "Naam"
+        txtNaam.DataMember = "KlantenVanaf" : txtNaam.DataSource = de : txtNaam.DataField = "Naam"
+        Assert.Equal("Berend|Bas", String.Join("|", lst.Items.Cast(Of Object)()))
+        Assert.Equal("Berend", txtNaam.Text)
+        rs.MoveNext()
+        Assert.Equal("Bas", txtNaam.Text)
+
+        Dim cn As ADOConnection = de.Connections("Verbinding")
+        de.Dispose()
+        Assert.Equal(ADOObjectStateEnum.adStateClosed, rs.State)
+        Assert.Equal(ADOObjectStateEnum.adStateClosed, cn.State)
+        Assert.Equal(0, de.Recordsets.Count)
     End Sub
 
 End Class

@@ -1192,6 +1192,8 @@ Public Class ADOCommand
             EnsureParametersExist()
             ' the SQL action may now be build
             EnsureParameterSynched()
+            ' the placeholders take the names of the parameters, as in Execute
+            EnsureCommandText(cmdText)
         End If
     End Sub
 

@@ -833,8 +833,10 @@ Public Class ADOConnection
       ' with its Password emptied, so credentials passed to Open never stay in
       ' ConnectionString.
       Dim cs As String = connectionString
-      If userID IsNot Nothing Then ADOHelpers.SetAttribute(connectionString, "User ID", userID)
-      If password IsNot Nothing Then ADOHelpers.SetAttribute(connectionString, "Password", password)
+      ' As in ADO, an empty user ID or password leaves the one in the string (the Adodc passes its
+      ' empty UserName and Password).
+      If Not String.IsNullOrEmpty(userID) Then ADOHelpers.SetAttribute(connectionString, "User ID", userID)
+      If Not String.IsNullOrEmpty(password) Then ADOHelpers.SetAttribute(connectionString, "Password", password)
       ' -1 means options were not given and is treated as 0, the synchronous path.
       If options = -1 Then options = 0
       ' Only SqlClient receives the timeout through the connection string, and only when it

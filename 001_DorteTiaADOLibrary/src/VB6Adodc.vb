@@ -360,6 +360,9 @@ Partial Public Class VB6Adodc
             ' An empty Recordset has both BOF and EOF set, and MoveFirst would raise an error on
             ' it, so this runs only when records exist.
             Recordset.MoveFirst()
+        Else
+            ' Open raised MoveComplete while events were muted: the buttons get their state here.
+            Recordset_MoveComplete(ADOEventReasonEnum.adRsnMove, Nothing, ADOEventStatusEnum.adStatusOK, Recordset)
         End If
 
         ' notify to all CodeConsumer components that this object is now usable
