@@ -463,9 +463,15 @@ Public Class ControlsTests
     <Fact>
     Public Sub AdodcOpensItsRecordSourceAndWritesEditsToTheTable()
         Dim strConnect As String = mtdDatabase()
-        Dim dc As New VB6Adodc() With {.ConnectionString = strConnect, .RecordSource = "SELECT ID, Naam FROM Klanten ORDER BY ID",
+        Dim dc As New VB6Adodc() With {.ConnectionString = strConnect, .RecordSource = "SELECT * FROM Bestaatniet",
             .CommandType = ADOCommandTypeEnum.adCmdText, .CursorLocation = ADOCursorLocationEnum.adUseClient, .LockType = ADOLockTypeEnum.adLockOptimistic}
-        AddHandler dc.Error, Sub(n, ByRef d, sc, src, hf, hc, ByRef c) c = True
+        Dim strError As String = Nothing
+        AddHandler dc.Error, Sub(n, ByRef d, sc, src, hf, hc, ByRef c)
+                                 strError = d
+                                 c = True
+                             End Sub
+        ' A RecordSource replaced before the form loads is never opened.
+        dc.RecordSource = "SELECT ID, Naam FROM Klanten ORDER BY ID"
         Dim txtNaam As New BoundTextBox() With {.Top = 40}
         txtNaam.DataSource = dc : txtNaam.DataField = "Naam"
         mtdShow(dc, txtNaam)
@@ -484,6 +490,7 @@ Public Class ControlsTests
         dc.Refresh()
         Assert.Equal(1, dc.Recordset.RecordCount)
         Assert.Equal("Berend", txtNaam.Text)
+        Assert.Null(strError)
     End Sub
 
     ' A data environment as the designer makes one: a connection, commands with parameters and

@@ -235,7 +235,9 @@ Partial Public Class VB6Adodc
             ' don't destroy the Recordset unless the property really changed
             If m_RecordSource <> Value Then
                 ' Closing here means the next read of Recordset builds a new one from the updated
-                ' RecordSource.
+                ' RecordSource. Cleared first, as in ConnectionString, so the close opens nothing
+                ' with the old one.
+                m_RecordSource = ""
                 CloseTheRecordset()
             End If
 
