@@ -18,6 +18,10 @@ dotnet build Backend.sln -nologo -v:q
 
 [ "${1:-}" = "--no-test" ] && exit 0
 
+# The database tests talk to the SQL Server stand-in; it stops when this script ends.
+bash stubs/SqlServer/sqlserver.sh start
+trap 'bash stubs/SqlServer/sqlserver.sh stop' EXIT
+
 export MONO_IOMAP=all
 export TEMP="${TEMP:-/tmp}"
 runner="$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48)/xunit.console.exe"

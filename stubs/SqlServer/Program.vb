@@ -2,7 +2,8 @@
 ' reach through System.Data.SqlClient. It listens on 127.0.0.1 and answers the TDS requests that
 ' Mono's SqlClient sends (pre-login without encryption, SQL Server authentication, SQL batches,
 ' RPC, transaction requests), and hands the SQL to SQLite: each database is a SQLite file in the
-' data folder, "master" among them, and master keeps the logins and their database users.
+' data folder (master, tempdb, model and msdb to begin with), and master keeps the logins and
+' their database users.
 ' Settings: SQLSERVER_PORT (or the first argument; default 14330), SQLSERVER_DATA (or the second
 ' argument; default "sqlserver-standin" in the temp folder) and SQLSERVER_SA_PASSWORD (the
 ' password of the login "sa"; default "StandIn#1").
@@ -48,6 +49,9 @@ Friend Module Catalog
 
     Sub Initialise(saPassword As String)
         Directory.CreateDirectory(DataFolder)
+        For Each systemDatabase In {"tempdb", "model", "msdb"}
+            Open(systemDatabase).Dispose()
+        Next
         Using cn As SqliteConnection = Open("master")
             Execute(cn, "CREATE TABLE IF NOT EXISTS sys_logins (name TEXT PRIMARY KEY COLLATE NOCASE, password TEXT, " &
                         "default_database TEXT, sid BLOB)", Nothing)
