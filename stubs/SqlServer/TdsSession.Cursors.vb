@@ -164,11 +164,14 @@ Partial Friend Class TdsSession
                 If added IsNot Nothing Then c.Members.Add(added)
             End If
         ElseIf (opType And 3) <> 0 Then
-            If c.KeyIndexes.Count = 0 OrElse c.Members Is Nothing OrElse position < 1 OrElse position > c.Members.Count Then
+            ' A dynamic cursor finds its row by running its query again.
+            Dim rows As List(Of Object()) = If(c.Members, CursorQuery(c).Item2)
+            If c.KeyIndexes.Count = 0 OrElse position < 1 OrElse position > rows.Count Then
                 Throw New SqlServerException(16, 16931, "There are no rows in the current fetch buffer.")
             End If
             Dim where As New List(Of String), vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-            Dim key As Object() = If((c.Scroll And 1) <> 0, c.Members(position - 1), c.KeyIndexes.Select(Function(i) c.Members(position - 1)(i)).ToArray())
+            Dim key As Object() = If(c.Members IsNot Nothing AndAlso (c.Scroll And 1) <> 0, rows(position - 1),
+                                     c.KeyIndexes.Select(Function(i) rows(position - 1)(i)).ToArray())
             For k As Integer = 0 To c.KeyIndexes.Count - 1
                 where.Add(String.Format("[{0}] = @k{1}", c.Columns(c.KeyIndexes(k)).BaseColumn, k))
                 vars("@k" & k) = key(k)
@@ -188,7 +191,8 @@ Partial Friend Class TdsSession
             Using cmd As SqliteCommand = CreateCommand(sql, vars)
                 affected = cmd.ExecuteNonQuery()
             End Using
-            If (opType And 2) <> 0 Then
+            If c.Members Is Nothing Then
+            ElseIf (opType And 2) <> 0 Then
                 c.Members.RemoveAt(position - 1)
                 c.BufferCount = 0
             ElseIf (c.Scroll And 1) = 0 Then

@@ -517,7 +517,7 @@ Partial Friend Class TdsSession
         s = Regex.Replace(s, "^(\s*)DELETE\s+(?!FROM\b)", "$1DELETE FROM ", I)
         s = Regex.Replace(s, "^(\s*)INSERT\s+(?!INTO\b)", "$1INSERT INTO ", I)
         If Regex.IsMatch(s, "\bIDENTITY\b", I) AndAlso Regex.IsMatch(s, "^\s*CREATE\s+TABLE", I) Then
-            s = Regex.Replace(s, "\b(?:INT|INTEGER|BIGINT|SMALLINT)\s+(?:NOT\s+NULL\s+)?IDENTITY\s*(?:\(\s*\d+\s*,\s*\d+\s*\))?((?:\s+NOT\s+NULL|\s+NULL|\s+(?:CONSTRAINT\s+\S+\s+)?PRIMARY\s+KEY)*)",
+            s = Regex.Replace(s, "\b(?:INT|INTEGER|BIGINT|SMALLINT)\s+(?:NOT\s+NULL\s+)?IDENTITY(?:\s*\(\s*\d+\s*,\s*\d+\s*\))?((?:\s+NOT\s+NULL|\s+NULL|\s+(?:CONSTRAINT\s+\S+\s+)?PRIMARY\s+KEY)*)",
                               "INTEGER PRIMARY KEY AUTOINCREMENT NOT NULL", I)
             s = Regex.Replace(s, ",\s*(?:CONSTRAINT\s+\S+\s+)?PRIMARY\s+KEY\s*\([^)]*\)", "", I)
         End If
