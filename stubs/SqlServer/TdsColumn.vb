@@ -96,13 +96,6 @@ Friend Class TdsColumn
         If typeName IsNot Nothing Then Me.TypeName = typeName
     End Sub
 
-    ''' <summary>The column as SQL Server declares it, for error texts and procedure parameters.</summary>
-    ReadOnly Property IsCharacter As Boolean
-        Get
-            Return Type = NVARCHAR
-        End Get
-    End Property
-
     Sub WriteTypeInfo(w As BinaryWriter)
         w.Write(Type)
         Select Case Type

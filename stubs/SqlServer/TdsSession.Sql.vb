@@ -428,9 +428,46 @@ Partial Friend Class TdsSession
                 c.Identity = CBool(s("IsAutoIncrement"))
                 c.Nullable = Not (s("AllowDBNull") IsNot DBNull.Value AndAlso Not CBool(s("AllowDBNull")))
             Next
+            rdr.Close()
+            If keyInfo AndAlso raw.Count > 0 AndAlso columns.Any(Function(c) c.Hidden) Then FillHiddenKeys(cmd, columns, raw)
             Return Tuple.Create(columns, CoerceRows(columns, raw))
         End Using
     End Function
+
+    ''' <summary>
+    ''' SQLite's key reader names the key columns a query leaves out (browse mode's hidden
+    ''' columns) but gives no values for them: the query runs again with those columns added.
+    ''' </summary>
+    Private Shared Sub FillHiddenKeys(cmd As SqliteCommand, columns As List(Of TdsColumn), raw As List(Of Object()))
+        Dim t As New MaskedText(cmd.CommandText)
+        If Regex.IsMatch(t.Code, "\b(DISTINCT|GROUP\s+BY|UNION|EXCEPT|INTERSECT)\b", RegexOptions.IgnoreCase) Then Return
+        Dim from As Match = Nothing, depth As Integer = 0
+        For Each m As Match In Regex.Matches(t.Code, "[()]|\bFROM\b", RegexOptions.IgnoreCase)
+            If m.Value = "(" Then depth += 1 Else If m.Value = ")" Then depth -= 1 Else If depth = 0 Then from = m : Exit For
+        Next
+        If from Is Nothing Then Return
+        Dim tail As String = t.Code.Substring(from.Index)
+        Dim hidden As List(Of Integer) = Enumerable.Range(0, columns.Count).Where(Function(i) columns(i).Hidden).ToList()
+        Dim extra As New StringBuilder
+        For Each i In hidden
+            Dim table As String = columns(i).BaseTable
+            Dim ref As Match = Regex.Match(tail, "(?:FROM|JOIN|,)\s*\[?" & Regex.Escape(table) & "\]?(?:\s+(?:AS\s+)?\[?(?!(?:WHERE|JOIN|INNER|LEFT|RIGHT|OUTER|CROSS|NATURAL|ON|ORDER|GROUP|HAVING|LIMIT)\b)(\w+)\]?)?", RegexOptions.IgnoreCase)
+            extra.AppendFormat(", {0}.[{1}]", If(ref.Groups(1).Success, ref.Groups(1).Value, "[" & table & "]"), columns(i).BaseColumn)
+        Next
+        cmd.CommandText = t.Restore(t.Code.Substring(0, from.Index) & extra.ToString() & " " & tail)
+        Try
+            Using rdr As SqliteDataReader = cmd.ExecuteReader()
+                Dim n As Integer = 0
+                While n < raw.Count AndAlso rdr.Read()
+                    For k As Integer = 0 To hidden.Count - 1
+                        raw(n)(hidden(k)) = rdr.GetValue(rdr.FieldCount - hidden.Count + k)
+                    Next
+                    n += 1
+                End While
+            End Using
+        Catch ex As SqliteException
+        End Try
+    End Sub
 
     ''' <summary>Values that do not fit the declared type turn their column into nvarchar(max).</summary>
     Private Shared Function CoerceRows(columns As List(Of TdsColumn), raw As List(Of Object())) As List(Of Object())
