@@ -30,6 +30,11 @@ Partial Friend Class TdsSession
 
     Friend Function Connection() As SqliteConnection
         Dim cn As SqliteConnection = Nothing
+        If Not Catalog.Exists(Database) Then
+            ' The database was dropped by another session.
+            If Connections.TryGetValue(Database, cn) Then cn.Dispose() : Connections.Remove(Database)
+            Throw New SqlServerException(16, 911, String.Format("Database '{0}' does not exist. Make sure that the name is entered correctly.", Database))
+        End If
         If Not Connections.TryGetValue(Database, cn) Then
             cn = Catalog.Open(Database)
             Connections(Database) = cn
@@ -333,7 +338,7 @@ Partial Friend Class TdsSession
     Private Function CreateCommand(sql As String, vars As Dictionary(Of String, Object)) As SqliteCommand
         Dim cmd As SqliteCommand = Connection().CreateCommand()
         cmd.CommandText = sql
-        For Each name As String In Masked(sql).Matches("@\w+").Cast(Of Match)().Select(Function(x) x.Value).Distinct(StringComparer.OrdinalIgnoreCase)
+        For Each name As String In New MaskedText(sql).Matches("@\w+").Cast(Of Match)().Select(Function(x) x.Value).Distinct(StringComparer.OrdinalIgnoreCase)
             Dim value As Object = Nothing
             If vars Is Nothing OrElse Not vars.TryGetValue(name, value) Then
                 cmd.Dispose()
@@ -520,11 +525,6 @@ Partial Friend Class TdsSession
 #End Region
 
 #Region "Dialect"
-
-    ''' <summary>String literals are set aside while the dialect is translated, then put back.</summary>
-    Private Shared Function Masked(sql As String) As MaskedText
-        Return New MaskedText(sql)
-    End Function
 
     ''' <summary>Translates SQL Server's dialect into SQLite's; TOP n is handed back through setTop.</summary>
     Friend Function Translate(sql As String, setTop As Action(Of Integer)) As String

@@ -23,6 +23,7 @@ start)
     SQLSERVER_DATA="$state/data" nohup mono "$here/bin/Debug/SqlServerStandIn.exe" "$port" >"$state/log" 2>&1 &
     echo $! >"$state/pid"
     for _ in $(seq 100); do
+        kill -0 "$(cat "$state/pid")" 2>/dev/null || break
         if (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null; then exit 0; fi
         sleep 0.1
     done
