@@ -425,8 +425,8 @@ Partial Public Class ADORecordset
         If affectRecords = ADOAffectEnum.adAffectCurrent Then
             If IsServerCursor() Then
                 sp_cursor(CursorHandle, 34, 1)
-                ' The count never drops below zero.
-                If m_RecordCount > 0 Then m_RecordCount -= 1
+                ' The deleted row stays in the keyset as a hole that moves step over, so the
+                ' count, which absolute moves rely on, keeps it.
             End If
             CurrentDataViewRow.Row.Delete()
             CheckImplicitUpdateBatch()
@@ -499,6 +499,11 @@ Partial Public Class ADORecordset
             recordset.MaxRecords = MaxRecords
             ' Passing the index makes the new recordset run the next statement, not the first.
             recordset.SqlCommandIndex = SqlCommandIndex
+            ' The connection runs one reader at a time, so this one is closed first.
+            If DataReader IsNot Nothing Then DataReader.Close()
+            ' The new recordset takes over the command that Open made, which Close below would
+            ' otherwise dispose.
+            recordset.ActiveCommandIsTemporary = ActiveCommandIsTemporary : ActiveCommandIsTemporary = False
             recordset.CreateNetObject(LibraryKind)
         ElseIf ActiveCommand.Command.CommandType = CommandType.StoredProcedure Then
             If CursorLocation = ADOCursorLocationEnum.adUseClient Then

@@ -456,6 +456,7 @@ Partial Public Class ADORecordset
         If Me.Fields.KeyFields.Count() = 0 OrElse Not Me.Fields.ContainsNonNullableKey Then
             sp_cursorclose(m_CursorHandle)
             m_CursorHandle = 0
+            m_DataTable = Nothing : SchemaTable = Nothing : m_Fields = Nothing
             Throw New NotSupportedException("Server-side cursors must include at least one non-nullable key column.")
         End If
 

@@ -72,8 +72,11 @@ Partial Friend Class TdsSession
         ElseIf (c.Scroll And 1) <> 0 AndAlso c.KeyIndexes.Count > 0 Then
             c.Members = result.Item2.Select(Function(r) c.KeyIndexes.Select(Function(i) r(i)).ToArray()).ToList()
         Else
+            ' A keyset cursor over rows without a key becomes static, as the server tells back.
+            If (c.Scroll And 1) <> 0 Then c.Scroll = 8
             c.Members = result.Item2
         End If
+        If params.Count > 2 AndAlso params(2).Value IsNot DBNull.Value Then params(2).Value = c.Scroll
         Dim handle As Integer = Threading.Interlocked.Increment(NextCursor)
         Cursors(handle) = c
         params(0).Value = handle
@@ -113,7 +116,7 @@ Partial Friend Class TdsSession
         Done(TokenDoneInProc, 0, &HC1, wanted.Count)
     End Sub
 
-    ''' <summary>The rows at the given positions; a keyset row deleted meanwhile is left out.</summary>
+    ''' <summary>The rows at the given positions; a keyset row deleted meanwhile comes as a row of NULLs (a hole).</summary>
     Private Function FetchRows(c As ServerCursor, positions As List(Of Integer)) As List(Of Object())
         Dim rows As New List(Of Object())
         If positions.Count = 0 Then Return rows
@@ -129,7 +132,8 @@ Partial Friend Class TdsSession
         For Each n In positions
             Dim key As String = String.Join(ChrW(0), c.Members(n - 1).Select(Function(v) Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))
             Dim row As Object() = Nothing
-            If byKey.TryGetValue(key, row) Then rows.Add(row)
+            If Not byKey.TryGetValue(key, row) Then row = c.Columns.Select(Function(x) CObj(DBNull.Value)).ToArray()
+            rows.Add(row)
         Next
         Return rows
     End Function
@@ -192,7 +196,7 @@ Partial Friend Class TdsSession
                 affected = cmd.ExecuteNonQuery()
             End Using
             If c.Members Is Nothing Then
-            ElseIf (opType And 2) <> 0 Then
+            ElseIf (opType And 2) <> 0 AndAlso (c.Scroll And 1) = 0 Then
                 c.Members.RemoveAt(position - 1)
                 c.BufferCount = 0
             ElseIf (c.Scroll And 1) = 0 Then
