@@ -9,6 +9,7 @@ Partial Public Class ADOCommand
     ''' </summary>
     Friend Function CreateDataReader(ByVal behavior As CommandBehavior) As DbDataReader
         PrepareInnerCommand()
+        EnsureTransaction()
         Try
             Return Command.ExecuteReader(behavior)
         Catch ex As DbException When Me.CommandType = ADOCommandTypeEnum.adCmdUnknown AndAlso

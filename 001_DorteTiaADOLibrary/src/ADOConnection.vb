@@ -939,6 +939,11 @@ Public Class ADOConnection
          ADOException.Raise(-2147467259, ex.Message, ex)
       ElseIf TypeOf ex Is InvalidOperationException AndAlso ex.Message.Contains(" provider is not registered on the local machine") Then
          ADOException.Raise(3706, Nothing, ex)
+      ElseIf TypeOf ex Is SqlClient.SqlException Then
+         ' The server's errors go to Errors and the first is raised, as Execute does.
+         Errors.Clear()
+         Errors.FillFromDBException(ex)
+         ADOException.Raise(Errors(0).Number, Errors(0).Description, ex)
       Else
          Throw ex
       End If
@@ -970,6 +975,7 @@ Public Class ADOConnection
          ' Count + 1 reports the level that was attempted.
          Transactions.Push(tx)
          OnBeginTransComplete(Transactions.Count, Nothing, ADOEventStatusEnum.adStatusOK, Me)
+         Return Transactions.Count
       Catch ex As Exception
          Dim adoException As ADOError = New ADOError(ex)
          OnBeginTransComplete(Transactions.Count + 1, adoException, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
@@ -1261,6 +1267,8 @@ Public Class ADOConnection
       Catch ex As ArgumentException When ex.Message.StartsWith("The requested collection")
          ADOException.ProviderUnableToPerformOperation()
       End Try
+      ' No reader stands behind the table, so its fields take their metadata from the table.
+      rs.SchemaTable = rs.DataTable.CreateDataReader().GetSchemaTable()
 
       Return rs
    End Function

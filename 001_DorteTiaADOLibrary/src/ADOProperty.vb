@@ -20,11 +20,11 @@ Public Class ADOProperty
         Me.Parent = parent
         m_Name = name
         m_Type = type
-        ' Setting through the properties rather than the fields means construction is traced
-        ' and validated. An invalid initial value throws here, and an initial "Extended
-        ' Properties" value is written into the connection string.
+        ' Attributes is set through the property, so construction is traced. The initial value
+        ' is the provider's own and goes to the field: neither checked nor written back into
+        ' the connection string, which an open or non-OleDb connection would refuse.
         Me.Attributes = attributes
-        Me.Value = value
+        m_Value = value
     End Sub
 
     Public Property Attributes() As Integer

@@ -329,9 +329,9 @@ Partial Public Class ADORecordset
             ' create from firehose data reader
             ActiveCommand.CommandText = ApplyMaxRecords(commandTexts(SqlCommandIndex))
 
-            Dim cmdBehavior As CommandBehavior = CommandBehavior.Default
+            Dim cmdBehavior As CommandBehavior = CommandBehavior.KeyInfo
             ' CommandBehavior applies only to the server location. With the client location
-            ' every row is read into a DataTable regardless.
+            ' every row is read into a DataTable, with the key columns marked for write-back.
             If CursorLocation = ADOCursorLocationEnum.adUseServer Then
                 cmdBehavior = Me.CommandBehavior
             End If
