@@ -1,5 +1,6 @@
 ' Builds a recordset in memory, edits it, filters it, saves it to a file, opens the file again
-' and prints what it holds.
+' and prints what it holds. Then does the same kind of work in a database (Database.vb), on the
+' SQL Server stand-in, which must be running (stubs/SqlServer/sqlserver.sh start).
 ' Run: dotnet build examples/AdoExample && mono examples/AdoExample/bin/Debug/AdoExample.exe [file]
 Module Program
 
@@ -51,6 +52,8 @@ Module Program
         Console.WriteLine("Read back from {0} ({1}):", fileName, copy.RecordCount)
         Print(copy)
         copy.Close()
+
+        Database.Run()
     End Sub
 
     Private Sub Print(ByVal rs As ADORecordset)
