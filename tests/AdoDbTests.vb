@@ -111,6 +111,9 @@ Public Class AdoDbTests
         Assert.Equal("c", rs.Fields(0).Value)
         rs.MoveNext()
         Assert.True(rs.EOF)
+        ' MoveFirst runs the query again.
+        rs.MoveFirst()
+        Assert.Equal("b", rs.Fields("Name").Value)
         rs.Close()
         cn.Close()
     End Sub

@@ -1127,20 +1127,23 @@ Public Class ADOConnection
       Dim cmd As New ADOCommand(LibraryKind)
       ' Only asynchronous commands are remembered, so Cancel can reach their thread.
       If ADOHelpers.IsAsyncCommand(options) Then ExecutingCommand = cmd
+      Dim rs As ADORecordset = Nothing
       Try
          cmd.ActiveConnection = Me
          cmd.SynchronizingObject = SynchronizingObject
          cmd.CommandTimeout = CommandTimeout
          cmd.CommandText = commandText
          cmd.IgnoreDataSchema = IgnoreDataSchema
-         Return cmd.Execute(recordsAffected, Nothing, options)
+         rs = cmd.Execute(recordsAffected, Nothing, options)
+         Return rs
       Catch ex As Exception
          ' Cancel runs before the exception is rethrown, so no pending open or execute thread
          ' outlives the failure.
          Cancel() : Throw
       Finally
-         ' A command still running on its own thread is not disposed here.
-         If cmd.ExecuteThread Is Nothing Then cmd.Dispose()
+         ' A command still running on its own thread, or kept by the recordset as its
+         ' ActiveCommand (MoveFirst and Requery run it again), is not disposed here.
+         If cmd.ExecuteThread Is Nothing AndAlso (rs Is Nothing OrElse rs.ActiveCommand IsNot cmd) Then cmd.Dispose()
       End Try
    End Function
 
