@@ -941,6 +941,11 @@ Public Class ADOConnection
          ADOException.Raise(-2147467259, ex.Message, ex)
       ElseIf TypeOf ex Is InvalidOperationException AndAlso ex.Message.Contains(" provider is not registered on the local machine") Then
          ADOException.Raise(3706, Nothing, ex)
+      ElseIf TypeOf ex Is SqlClient.SqlException Then
+         ' The server's errors go to Errors and the first is raised, as Execute does.
+         Errors.Clear()
+         Errors.FillFromDBException(ex)
+         ADOException.Raise(Errors(0).Number, Errors(0).Description, ex)
       Else
          Throw ex
       End If
@@ -972,6 +977,7 @@ Public Class ADOConnection
          ' Count + 1 reports the level that was attempted.
          Transactions.Push(tx)
          OnBeginTransComplete(Transactions.Count, Nothing, ADOEventStatusEnum.adStatusOK, Me)
+         Return Transactions.Count
       Catch ex As Exception
          Dim adoException As ADOError = New ADOError(ex)
          OnBeginTransComplete(Transactions.Count + 1, adoException, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
@@ -1123,20 +1129,23 @@ Public Class ADOConnection
       Dim cmd As New ADOCommand(LibraryKind)
       ' Only asynchronous commands are remembered, so Cancel can reach their thread.
       If ADOHelpers.IsAsyncCommand(options) Then ExecutingCommand = cmd
+      Dim rs As ADORecordset = Nothing
       Try
          cmd.ActiveConnection = Me
          cmd.SynchronizingObject = SynchronizingObject
          cmd.CommandTimeout = CommandTimeout
          cmd.CommandText = commandText
          cmd.IgnoreDataSchema = IgnoreDataSchema
-         Return cmd.Execute(recordsAffected, Nothing, options)
+         rs = cmd.Execute(recordsAffected, Nothing, options)
+         Return rs
       Catch ex As Exception
          ' Cancel runs before the exception is rethrown, so no pending open or execute thread
          ' outlives the failure.
          Cancel() : Throw
       Finally
-         ' A command still running on its own thread is not disposed here.
-         If cmd.ExecuteThread Is Nothing Then cmd.Dispose()
+         ' A command still running on its own thread, or kept by the recordset as its
+         ' ActiveCommand (MoveFirst and Requery run it again), is not disposed here.
+         If cmd.ExecuteThread Is Nothing AndAlso (rs Is Nothing OrElse rs.ActiveCommand IsNot cmd) Then cmd.Dispose()
       End Try
    End Function
 
@@ -1263,6 +1272,8 @@ Public Class ADOConnection
       Catch ex As ArgumentException When ex.Message.StartsWith("The requested collection")
          ADOException.ProviderUnableToPerformOperation()
       End Try
+      ' No reader stands behind the table, so its fields take their metadata from the table.
+      rs.SchemaTable = rs.DataTable.CreateDataReader().GetSchemaTable()
 
       Return rs
    End Function
