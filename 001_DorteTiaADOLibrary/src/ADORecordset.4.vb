@@ -160,6 +160,9 @@ Partial Public Class ADORecordset
 
       ' Just set the informational properties
       SavedDestination = fileName
+      m_CursorLocation = ADOCursorLocationEnum.adUseClient
+      m_CursorType = ADOCursorTypeEnum.adOpenStatic
+      m_LockType = ADOLockTypeEnum.adLockBatchOptimistic
 
       ' Done
       Exit Sub
@@ -416,11 +419,13 @@ Partial Public Class ADORecordset
       End If
       ' Set bits in the field attributes
       field.Attributes = ADOHelpers.EvalStandaloneFieldAttributes(adoType, field.Attributes)
-      column.AllowDBNull = (field.Attributes And (ADOFieldAttributesEnum.adFldIsNullable Or ADOFieldAttributesEnum.adFldMayBeNull)) <> 0
+      column.AllowDBNull = (field.Attributes And (ADOFieldAttributeEnum.adFldIsNullable Or ADOFieldAttributeEnum.adFldMayBeNull)) <> 0
     Next
 
     ' Eventually remembers the new Table
     m_DataTable = table
+    ' The new table has no rows, so the recordset opens at both BOF and EOF.
+    m_BOF = True : m_EOF = True
 
     ' Remove any possible constraint
     RemoveDataTableConstraints()

@@ -224,6 +224,13 @@ Partial Public Class ADORecordset
         copy.SetRowIndex(0)
         copy.Filter = 0 : copy.Sort = ""
         copy.m_Fields = Nothing
+        ' A stand-alone recordset keeps its column definitions only in its fields, so the
+        ' copy's new fields take them over.
+        If Standalone Then
+            For Each fld As ADOField In copy.Fields
+                fld.CopyDefinition(Fields(fld.Index))
+            Next
+        End If
         ' Properties are copied into a fresh collection so later changes on either recordset do
         ' not reach the other.
         copy.m_Properties = New ADOProperties(copy, True)
@@ -234,7 +241,7 @@ Partial Public Class ADORecordset
         copy.ActiveCommandIsTemporary = False : copy.ActiveConnectionSetToNothing = False
         copy.BufferPositions = Nothing : copy.EditInProgress = False
         copy.IgnoreMoveEvents = False : copy.SavedDestination = Nothing
-        copy.m_BoundControls.Clear() : copy.BindingManager = Nothing
+        copy.m_BoundControls = New List(Of IVB6BoundControl)() : copy.BindingManager = Nothing
         If m_ActiveCommand IsNot Nothing Then
             m_DataAdapter = ADOHelpers.CreateDataAdapter(copy.m_ActiveCommand)
         End If
@@ -418,8 +425,8 @@ Partial Public Class ADORecordset
         If affectRecords = ADOAffectEnum.adAffectCurrent Then
             If IsServerCursor() Then
                 sp_cursor(CursorHandle, 34, 1)
-                ' The count never drops below zero.
-                If m_RecordCount > 0 Then m_RecordCount -= 1
+                ' The deleted row stays in the keyset as a hole that moves step over, so the
+                ' count, which absolute moves rely on, keeps it.
             End If
             CurrentDataViewRow.Row.Delete()
             CheckImplicitUpdateBatch()
@@ -492,6 +499,11 @@ Partial Public Class ADORecordset
             recordset.MaxRecords = MaxRecords
             ' Passing the index makes the new recordset run the next statement, not the first.
             recordset.SqlCommandIndex = SqlCommandIndex
+            ' The connection runs one reader at a time, so this one is closed first.
+            If DataReader IsNot Nothing Then DataReader.Close()
+            ' The new recordset takes over the command that Open made, which Close below would
+            ' otherwise dispose.
+            recordset.ActiveCommandIsTemporary = ActiveCommandIsTemporary : ActiveCommandIsTemporary = False
             recordset.CreateNetObject(LibraryKind)
         ElseIf ActiveCommand.Command.CommandType = CommandType.StoredProcedure Then
             If CursorLocation = ADOCursorLocationEnum.adUseClient Then

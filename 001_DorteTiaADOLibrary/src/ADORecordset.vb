@@ -329,9 +329,9 @@ Partial Public Class ADORecordset
             ' create from firehose data reader
             ActiveCommand.CommandText = ApplyMaxRecords(commandTexts(SqlCommandIndex))
 
-            Dim cmdBehavior As CommandBehavior = CommandBehavior.Default
+            Dim cmdBehavior As CommandBehavior = CommandBehavior.KeyInfo
             ' CommandBehavior applies only to the server location. With the client location
-            ' every row is read into a DataTable regardless.
+            ' every row is read into a DataTable, with the key columns marked for write-back.
             If CursorLocation = ADOCursorLocationEnum.adUseServer Then
                 cmdBehavior = Me.CommandBehavior
             End If
@@ -456,6 +456,7 @@ Partial Public Class ADORecordset
         If Me.Fields.KeyFields.Count() = 0 OrElse Not Me.Fields.ContainsNonNullableKey Then
             sp_cursorclose(m_CursorHandle)
             m_CursorHandle = 0
+            m_DataTable = Nothing : SchemaTable = Nothing : m_Fields = Nothing
             Throw New NotSupportedException("Server-side cursors must include at least one non-nullable key column.")
         End If
 
@@ -757,7 +758,7 @@ Partial Public Class ADORecordset
         For fieldIndex = 0 To fieldCount - 1
             fields2(fieldIndex) = Me.Fields(fieldIndexes(fieldIndex))
         Next fieldIndex
-        OnWillChangeField(fieldCount, fieldNames, status, Me)
+        OnWillChangeField(fieldCount, fields2, status, Me)
 
         Me.EditInProgress = True
 

@@ -235,7 +235,9 @@ Partial Public Class VB6Adodc
             ' don't destroy the Recordset unless the property really changed
             If m_RecordSource <> Value Then
                 ' Closing here means the next read of Recordset builds a new one from the updated
-                ' RecordSource.
+                ' RecordSource. Cleared first, as in ConnectionString, so the close opens nothing
+                ' with the old one.
+                m_RecordSource = ""
                 CloseTheRecordset()
             End If
 
@@ -269,6 +271,14 @@ Partial Public Class VB6Adodc
             ' Assigning moves the WithEvents handlers to the new object. The previous Recordset is
             ' not closed here.
             m_Recordset = Value
+            ' An open Recordset from outside gets the bound controls, buttons and DataSourceOpen
+            ' that CreateTheRecordset gives its own.
+            If IgnoreRecordsetEvents OrElse Value Is Nothing OrElse Value.State = 0 Then Exit Property
+            For Each ctrl As IVB6BoundControl In BoundControls
+                Value.AddBoundControl(ctrl)
+            Next
+            Recordset_MoveComplete(ADOEventReasonEnum.adRsnMove, Nothing, ADOEventStatusEnum.adStatusOK, Value)
+            OnDataSourceOpen()
         End Set
     End Property
 
@@ -352,6 +362,9 @@ Partial Public Class VB6Adodc
             ' An empty Recordset has both BOF and EOF set, and MoveFirst would raise an error on
             ' it, so this runs only when records exist.
             Recordset.MoveFirst()
+        Else
+            ' Open raised MoveComplete while events were muted: the buttons get their state here.
+            Recordset_MoveComplete(ADOEventReasonEnum.adRsnMove, Nothing, ADOEventStatusEnum.adStatusOK, Recordset)
         End If
 
         ' notify to all CodeConsumer components that this object is now usable

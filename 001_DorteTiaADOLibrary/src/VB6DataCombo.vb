@@ -236,7 +236,7 @@ Public Class VB6DataCombo
             ' bound value; otherwise it is the text as typed. Setting it goes through
             ' BoundValue, which selects the matching item or clears the selection.
             If FindMatchingItem(Me.Text, True) >= 0 Then
-                Return ADOHelpers.FixNullString(BoundValue)
+                Return ADOHelpers.FixNullString(Convert.ToString(BoundValue))
             Else
                 Return Me.Text
             End If
@@ -351,7 +351,9 @@ Public Class VB6DataCombo
 
         ' The pending flag is cleared only once the list is actually being rebuilt.
         RefillPending = False
+        Clearing = True
         Me.Items.Clear()
+        Clearing = False
         Dim eof As Boolean
         If VB6DataList.RecordsetMoveFirst(rs, eof) Then
             ' Rows are read from a read-only clone, and the loop moves only r2's cursor, never
@@ -378,8 +380,10 @@ Public Class VB6DataCombo
     ''' </summary>
     Public Overrides Sub Refresh()
         MyBase.Refresh()
-        Refill()
+        ' On Mono, Items.Clear calls Refresh: the list that Refill is clearing is not refilled.
+        If Not Clearing Then Refill()
     End Sub
+    Private Clearing As Boolean
 
 
     <System.ComponentModel.Browsable(False), System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
@@ -442,13 +446,13 @@ Public Class VB6DataCombo
         End If
     End Sub
 
-    Public Event Click As VB6ByrefShortEventHandler Implements IVB6Control.Click
+    Public Event Click As VB6ByrefShortEventHandler
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
         MyBase.OnClick(e)
         Dim mouseArea As Short = GetMouseArea()
         VB6ByrefShortEventDispatcher.Raise(Me, "Click", mouseArea)
     End Sub
-    Public Event DblClick As VB6ByrefShortEventHandler Implements IVB6Control.DblClick
+    Public Event DblClick As VB6ByrefShortEventHandler
     Protected Overrides Sub OnDoubleClick(ByVal e As EventArgs)
         MyBase.OnDoubleClick(e)
         Dim mouseArea As Short = GetMouseArea()
@@ -518,7 +522,7 @@ Public Class VB6DataCombo
         End Set
     End Property
 
-    Public Event Change As VB6EventHandler Implements IVB6Control.Change
+    Public Event Change As VB6EventHandler
     Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
         MyBase.OnTextChanged(e)
         ' Every text change marks the data changed, including the text that selection copies
@@ -771,7 +775,7 @@ Public Class VB6DataCombo
             ' Values are compared as lowercase strings, and the first equal item is selected.
             ' When nothing matches, the selection is cleared, and that also empties Text
             ' through OnSelectedIndexChanged.
-            Dim s As String = ADOHelpers.FixNullString(value).ToLower
+            Dim s As String = ADOHelpers.FixNullString(Convert.ToString(value)).ToLower
             For i As Integer = 0 To Me.Items.Count - 1
                 If GetDataListItem(i).BoundValue.ToString.ToLower = s Then
                     SelectedIndex = i
@@ -818,7 +822,7 @@ Public Class VB6DataCombo
     End Sub
 
     <Browsable(False), DefaultValue(GetType(MousePointerConstants), "0")> _
-    Public Property MousePointer() As MousePointerConstants Implements IVB6Control.MousePointer
+    Public Property MousePointer() As MousePointerConstants
         Get
             Return m_MousePointer
         End Get
@@ -831,7 +835,7 @@ Public Class VB6DataCombo
 
 
     <VB6BinaryPropertyAttribute(VB6BinaryFormat.StdPicture), DefaultValueAttribute(GetType(System.Drawing.Icon), Nothing), Browsable(False)> _
-    Public Property MouseIcon() As System.Drawing.Icon Implements IVB6Control.MouseIcon
+    Public Property MouseIcon() As System.Drawing.Icon
         Get
             Return m_MouseIcon
         End Get
@@ -843,7 +847,7 @@ Public Class VB6DataCombo
     Private m_MouseIcon As System.Drawing.Icon
 
     <Category("Help"), Localizable(True), DefaultValue(0)> _
-    Public Property HelpContextID() As Integer Implements IVB6Control.HelpContextID
+    Public Property HelpContextID() As Integer
         Get
             Return m_HelpContextID
         End Get
@@ -854,7 +858,7 @@ Public Class VB6DataCombo
     Private m_HelpContextID As Integer
 
     <Localizable(True), DefaultValue(0), Category("Help")> _
-    Public Property WhatsThisHelpID() As Integer Implements IVB6Control.WhatsThisHelpID
+    Public Property WhatsThisHelpID() As Integer
         Get
             Return m_WhatsThisHelpID
         End Get
@@ -864,7 +868,7 @@ Public Class VB6DataCombo
     End Property
     Private m_WhatsThisHelpID As Integer
 
-    Public Sub ShowWhatsThis() Implements IVB6Control.ShowWhatsThis
+    Public Sub ShowWhatsThis()
         VB6Utils.ShowWhatsThisHelp(Me, App6.HelpFile, Me.Handle, HelpContextID, WhatsThisHelpID)
     End Sub
 
@@ -878,7 +882,7 @@ Public Class VB6DataCombo
     'VB6Library.IVB6DragDropSource Methods                          *
     '***************************************************************
     <DefaultValueAttribute(GetType(VBRUN.OLEDragConstants), "0"), Category("Behavior"), Localizable(True)> _
-    Public Property OLEDragMode() As VBRUN.OLEDragConstants Implements IVB6DragDropSource.OLEDragMode
+    Public Property OLEDragMode() As VBRUN.OLEDragConstants
         Get
             Return m_OLEDragMode
         End Get
@@ -888,12 +892,12 @@ Public Class VB6DataCombo
     End Property
     Private m_OLEDragMode As VBRUN.OLEDragConstants = VBRUN.OLEDragConstants.VbOLEDragManual
 
-    Public Event OLEStartDrag As VB6OLEStartDragEventHandler Implements IVB6DragDropSource.OLEStartDrag
+    Public Event OLEStartDrag As VB6OLEStartDragEventHandler
     Public Event OLECompleteDrag As VB6OLECompleteDragEventHandler
-    Public Event OLEDragOver As VB6OLEDragOverEventHandler Implements IVB6DragDropSource.OLEDragOver
+    Public Event OLEDragOver As VB6OLEDragOverEventHandler
     Public Event OLEGiveFeedback As VB6OLEGiveFeedbackEventHandler
-    Public Event OLEDragDrop As VB6OLEDragDropEventHandler Implements IVB6DragDropSource.OLEDragDrop
-    Public Event OLESetData As VB6OLESetDataEventHandler Implements IVB6DragDropSource.OLESetData
+    Public Event OLEDragDrop As VB6OLEDragDropEventHandler
+    Public Event OLESetData As VB6OLESetDataEventHandler
 
     Public Sub OLEDrag()
         VB6Utils.StartOLEDragDrop(Me, Nothing)
