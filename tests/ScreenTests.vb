@@ -121,7 +121,7 @@ Public Class ScreenTests
                                          frm.Close()
                                      ElseIf btnSave IsNot Nothing And cboFile IsNot Nothing Then
                                          cboFile.Text = parFile
-                                         btnSave.PerformClick()
+                                         frm.BeginInvoke(New MethodInvoker(AddressOf btnSave.PerformClick))
                                      ElseIf TypeOf frm Is frmScrSelectPart Then
                                          Dim pb As Control = CType(mtdMember(frm, "pbScreen"), Control)
                                          For Each objStep In {New With {.Name = "OnMouseDown", .At = parFrom}, New With {.Name = "OnMouseMove", .At = parTo}, New With {.Name = "OnMouseUp", .At = parTo}}
@@ -350,6 +350,7 @@ Public Class ScreenTests
     <Fact>
     Public Sub CommandLineOutputPrecedenceClipboardThenFileThenMail()
         mtdSta(Sub()
+                   mtdSetFolder(varFolder)
                    Using tmr = mtdDrive(Path.Combine(varFolder, "part.jpg"))
                        Assert.Equal(IntPtr.Zero, mtdClipboardOwner(True))
                        mtdMain("/part", "10", "20", "30", "40", "/email", "12", "/opslaan", "/klembord")
