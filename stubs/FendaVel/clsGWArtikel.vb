@@ -4,6 +4,7 @@
 
 <Serializable>
 Public Class clsGWArtikel
+    Inherits clsGWExtraVeldenRecord
     Friend varArtikelcode As String
     Friend varLeverancierID As Integer
     Friend varLeverancierCode As Integer
@@ -23,7 +24,6 @@ Public Class clsGWArtikel
     Friend varVoorraadControle As Boolean
     Friend varNonActief As Boolean
     Friend varVoorraadTechnisch As Decimal
-    Private varExtraVelden As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
 
     Public ReadOnly Property prpArtikelcodeGet As String
         Get
@@ -278,38 +278,8 @@ Public Class clsGWArtikel
         Return varArtikelcode
     End Function
 
-    Public Function mtdExtraVeldenCountGet() As Integer
-        Return mtdAdmi("mtdExtraVeldenCountGet").varArtikelExtraVelden.Count
-    End Function
-
-    Public Function mtdExtraVeldNaamGet(parIndex As Integer) As String
-        Return mtdExtraVeld("mtdExtraVeldNaamGet", mtdAdmi("mtdExtraVeldNaamGet").varArtikelExtraVelden, parIndex).varNaam
-    End Function
-
-    Public Function mtdExtraVeldDataOpIndexGet(parIndex As Integer) As Object
-        Return mtdExtraVeldDataOpNaamGet(mtdExtraVeldNaamGet(parIndex))
-    End Function
-
-    Public Function mtdExtraVeldDataOpNaamGet(parNaam As String) As Object
-        Dim varWaarde As Object = Nothing
-        varExtraVelden.TryGetValue(mtdExtraVeld("mtdExtraVeldDataOpNaamGet", mtdAdmi("mtdExtraVeldDataOpNaamGet").varArtikelExtraVelden, parNaam, Nothing).varNaam, varWaarde)
-        Return varWaarde
-    End Function
-
-    Public Sub mtdExtraVeldDataOpIndexSet(parIndex As Integer, parValue As Object)
-        varExtraVelden(mtdExtraVeldNaamGet(parIndex)) = parValue
-    End Sub
-
-    Public Sub mtdExtraVeldDataOpNaamSet(parNaam As String, parValue As Object)
-        varExtraVelden(mtdExtraVeld("mtdExtraVeldDataOpNaamSet", mtdAdmi("mtdExtraVeldDataOpNaamSet").varArtikelExtraVelden, parNaam, parValue).varNaam) = parValue
-    End Sub
-
-    Public Function mtdExtraVeldDataTypeOpIndexGet(parIndex As Integer) As Integer
-        Return mtdExtraVeld("mtdExtraVeldDataTypeOpIndexGet", mtdAdmi("mtdExtraVeldDataTypeOpIndexGet").varArtikelExtraVelden, parIndex).varDataType
-    End Function
-
-    Public Function mtdExtraVeldDataTypeOpNaamGet(parNaam As String) As Integer
-        Return mtdExtraVeld("mtdExtraVeldDataTypeOpNaamGet", mtdAdmi("mtdExtraVeldDataTypeOpNaamGet").varArtikelExtraVelden, parNaam, Nothing).varDataType
+    Friend Overrides Function mtdExtraVeldDefinities(parMethodNaam As String) As List(Of clsExtraVeld)
+        Return mtdAdmi(parMethodNaam).varArtikelExtraVelden
     End Function
 
     ''' <summary>

@@ -5,6 +5,7 @@ Imports System.Reflection
 
 <Serializable>
 Public Class clsGWKlant
+    Inherits clsGWExtraVeldenRecord
     Public Property prpRelatieCode As Integer
     Public Property prpRelatieCodeFactuurNaar As Integer
     Public Property prpNaam As String
@@ -55,7 +56,6 @@ Public Class clsGWKlant
     Public Property prpMemo As String
     Public Property prpKredietLimiet As Decimal
     Private varNonActief As Boolean
-    Private varExtraVelden As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>
     ''' No gateway call makes a customer inactive, so a customer stays active.
@@ -135,38 +135,8 @@ Public Class clsGWKlant
         Return prpRelatieCode
     End Function
 
-    Public Function mtdExtraVeldenCountGet() As Integer
-        Return mtdAdmi("mtdExtraVeldenCountGet").varKlantExtraVelden.Count
-    End Function
-
-    Public Function mtdExtraVeldNaamGet(parIndex As Integer) As String
-        Return mtdExtraVeld("mtdExtraVeldNaamGet", mtdAdmi("mtdExtraVeldNaamGet").varKlantExtraVelden, parIndex).varNaam
-    End Function
-
-    Public Function mtdExtraVeldDataOpIndexGet(parIndex As Integer) As Object
-        Return mtdExtraVeldDataOpNaamGet(mtdExtraVeldNaamGet(parIndex))
-    End Function
-
-    Public Function mtdExtraVeldDataOpNaamGet(parNaam As String) As Object
-        Dim varWaarde As Object = Nothing
-        varExtraVelden.TryGetValue(mtdExtraVeld("mtdExtraVeldDataOpNaamGet", mtdAdmi("mtdExtraVeldDataOpNaamGet").varKlantExtraVelden, parNaam, Nothing).varNaam, varWaarde)
-        Return varWaarde
-    End Function
-
-    Public Sub mtdExtraVeldDataOpIndexSet(parIndex As Integer, parValue As Object)
-        varExtraVelden(mtdExtraVeldNaamGet(parIndex)) = parValue
-    End Sub
-
-    Public Sub mtdExtraVeldDataOpNaamSet(parNaam As String, parValue As Object)
-        varExtraVelden(mtdExtraVeld("mtdExtraVeldDataOpNaamSet", mtdAdmi("mtdExtraVeldDataOpNaamSet").varKlantExtraVelden, parNaam, parValue).varNaam) = parValue
-    End Sub
-
-    Public Function mtdExtraVeldDataTypeOpIndexGet(parIndex As Integer) As Integer
-        Return mtdExtraVeld("mtdExtraVeldDataTypeOpIndexGet", mtdAdmi("mtdExtraVeldDataTypeOpIndexGet").varKlantExtraVelden, parIndex).varDataType
-    End Function
-
-    Public Function mtdExtraVeldDataTypeOpNaamGet(parNaam As String) As Integer
-        Return mtdExtraVeld("mtdExtraVeldDataTypeOpNaamGet", mtdAdmi("mtdExtraVeldDataTypeOpNaamGet").varKlantExtraVelden, parNaam, Nothing).varDataType
+    Friend Overrides Function mtdExtraVeldDefinities(parMethodNaam As String) As List(Of clsExtraVeld)
+        Return mtdAdmi(parMethodNaam).varKlantExtraVelden
     End Function
 
     Public Function mtdGWayKlantKortinggroepLijst() As String
