@@ -80,35 +80,40 @@ Friend Module Catalog
     Sub Execute(cn As SqliteConnection, sql As String, params As Dictionary(Of String, Object))
         Using cmd As SqliteCommand = cn.CreateCommand()
             cmd.CommandText = sql
-            If params IsNot Nothing Then
-                For Each p In params
-                    cmd.Parameters.AddWithValue(p.Key, p.Value)
-                Next
-            End If
+            AddParameters(cmd, params)
             cmd.ExecuteNonQuery()
         End Using
     End Sub
 
-    Function Query(sql As String, params As Dictionary(Of String, Object)) As List(Of Object())
+    ''' <summary>Binds the named values to the command's parameters.</summary>
+    Sub AddParameters(cmd As SqliteCommand, params As Dictionary(Of String, Object))
+        If params Is Nothing Then Exit Sub
+        For Each p In params
+            cmd.Parameters.AddWithValue(p.Key, p.Value)
+        Next
+    End Sub
+
+    ''' <summary>Every row that the command reads.</summary>
+    Function ReadRows(cmd As SqliteCommand) As List(Of Object())
         Dim rows As New List(Of Object())
+        Using rdr As SqliteDataReader = cmd.ExecuteReader()
+            While rdr.Read()
+                Dim row(rdr.FieldCount - 1) As Object
+                rdr.GetValues(row)
+                rows.Add(row)
+            End While
+        End Using
+        Return rows
+    End Function
+
+    Function Query(sql As String, params As Dictionary(Of String, Object)) As List(Of Object())
         SyncLock Gate
             Using cn As SqliteConnection = Open("master"), cmd As SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = sql
-                If params IsNot Nothing Then
-                    For Each p In params
-                        cmd.Parameters.AddWithValue(p.Key, p.Value)
-                    Next
-                End If
-                Using rdr As SqliteDataReader = cmd.ExecuteReader()
-                    While rdr.Read()
-                        Dim row(rdr.FieldCount - 1) As Object
-                        rdr.GetValues(row)
-                        rows.Add(row)
-                    End While
-                End Using
+                AddParameters(cmd, params)
+                Return ReadRows(cmd)
             End Using
         End SyncLock
-        Return rows
     End Function
 
     Sub Change(sql As String, params As Dictionary(Of String, Object))

@@ -116,21 +116,11 @@ Partial Friend Class TdsSession
     End Function
 
     Private Function QueryRowsPlain(sql As String, params As Dictionary(Of String, Object)) As List(Of Object())
-        Dim rows As New List(Of Object())
         Using cmd As SqliteCommand = Connection().CreateCommand()
             cmd.CommandText = sql
-            For Each p In params
-                cmd.Parameters.AddWithValue(p.Key, p.Value)
-            Next
-            Using rdr As SqliteDataReader = cmd.ExecuteReader()
-                While rdr.Read()
-                    Dim row(rdr.FieldCount - 1) As Object
-                    rdr.GetValues(row)
-                    rows.Add(row)
-                End While
-            End Using
+            AddParameters(cmd, params)
+            Return ReadRows(cmd)
         End Using
-        Return rows
     End Function
 
 #End Region

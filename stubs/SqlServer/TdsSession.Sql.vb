@@ -324,15 +324,9 @@ Partial Friend Class TdsSession
     End Function
 
     Friend Function QueryRows(sql As String, vars As Dictionary(Of String, Object)) As List(Of Object())
-        Dim rows As New List(Of Object())
-        Using cmd As SqliteCommand = CreateCommand(Translate(sql, Nothing), vars), rdr As SqliteDataReader = cmd.ExecuteReader()
-            While rdr.Read()
-                Dim row(rdr.FieldCount - 1) As Object
-                rdr.GetValues(row)
-                rows.Add(row)
-            End While
+        Using cmd As SqliteCommand = CreateCommand(Translate(sql, Nothing), vars)
+            Return ReadRows(cmd)
         End Using
-        Return rows
     End Function
 
     Private Function CreateCommand(sql As String, vars As Dictionary(Of String, Object)) As SqliteCommand
