@@ -8,9 +8,6 @@ Imports Xunit
 ''' </summary>
 Public Class AdoCursorTests
 
-    Private Shared ReadOnly ConnectionString As String = "Server=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "14330") &
-        ";User ID=sa;Password=" & If(Environment.GetEnvironmentVariable("SQLSERVER_SA_PASSWORD"), "StandIn#1")
-
     Public Sub New()
         ' Mono has no OleDb, the library's default kind.
         ADOConfig.LibraryKind = ADOLibraryKind.SqlClient
@@ -18,7 +15,7 @@ Public Class AdoCursorTests
 
     ''' <summary>Makes table (ID int key, Name) afresh with the rows 1..names.Length.</summary>
     Private Shared Sub MakeTable(table As String, keyed As Boolean, ParamArray names() As String)
-        Using cn As New SqlConnection(ConnectionString)
+        Using cn As New SqlConnection(SaConnectionString)
             cn.Open()
             Dim statements As New List(Of String) From {
                 "DROP TABLE IF EXISTS " & table,
@@ -37,7 +34,7 @@ Public Class AdoCursorTests
     ''' <summary>The table's rows as "ID:Name,...", read past the library.</summary>
     Private Shared Function TableRows(table As String) As String
         Dim result As New List(Of String)
-        Using cn As New SqlConnection(ConnectionString), cmd As New SqlCommand("SELECT ID, Name FROM " & table & " ORDER BY ID", cn)
+        Using cn As New SqlConnection(SaConnectionString), cmd As New SqlCommand("SELECT ID, Name FROM " & table & " ORDER BY ID", cn)
             cn.Open()
             Using reader As SqlDataReader = cmd.ExecuteReader()
                 While reader.Read()
@@ -50,7 +47,7 @@ Public Class AdoCursorTests
 
     Private Shared Function OpenConnection() As ADOConnection
         Dim cn As New ADOConnection()
-        cn.Open(ConnectionString)
+        cn.Open(SaConnectionString)
         Return cn
     End Function
 

@@ -7,23 +7,15 @@ Imports Xunit
 ''' </summary>
 Public Class AdoDbTests
 
-    Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "14330")
-    Private Shared ReadOnly SaPassword As String = If(Environment.GetEnvironmentVariable("SQLSERVER_SA_PASSWORD"), "StandIn#1")
-    Private Shared ReadOnly ConnectionString As String = "Server=" & Server & ";User ID=sa;Password=" & SaPassword
-
     Public Sub New()
         ' Mono has no OleDb, the library's default kind.
         ADOConfig.LibraryKind = ADOLibraryKind.SqlClient
     End Sub
 
-    Private Shared Function NewName(ByVal prefix As String) As String
-        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
     ''' <summary>An open connection with a new table (ID identity key, Name, Price) holding the given names at price 1.5.</summary>
     Private Shared Function OpenWithTable(ByVal table As String, ParamArray names() As String) As ADOConnection
         Dim cn As New ADOConnection()
-        cn.Open(ConnectionString)
+        cn.Open(SaConnectionString)
         cn.Execute("CREATE TABLE " & table & " (ID INT IDENTITY(1,1) PRIMARY KEY, Name NVARCHAR(30), Price MONEY)")
         For Each name As String In names
             cn.Execute("INSERT INTO " & table & " (Name, Price) VALUES ('" & name & "', 1.5)")
@@ -47,20 +39,10 @@ Public Class AdoDbTests
         Return String.Join(";", result)
     End Function
 
-    Private Shared Function ErrorNumberOf(ByVal action As Action) As Integer
-        Err.Clear()
-        Try
-            action()
-        Catch ex As Exception
-            Return Err.Number
-        End Try
-        Return 0
-    End Function
-
     <Fact>
     Public Sub ConnectionOpensWithBothKindsOfStringAndCloses()
         Dim cn As New ADOConnection()
-        cn.ConnectionString = ConnectionString
+        cn.ConnectionString = SaConnectionString
         cn.Open()
         Assert.Equal(CInt(ADOObjectStateEnum.adStateOpen), cn.State)
         Assert.Equal("master", cn.DefaultDatabase)
@@ -70,7 +52,7 @@ Public Class AdoDbTests
         Assert.Equal(CInt(ADOObjectStateEnum.adStateClosed), cn.State)
 
         ' An OLE DB-style string, with the credentials given to Open.
-        cn.Open("Provider=SQLOLEDB;Data Source=" & Server & ";Initial Catalog=tempdb", "sa", SaPassword)
+        cn.Open("Provider=SQLOLEDB;Data Source=" & StandInServer & ";Initial Catalog=tempdb", "sa", SaPassword)
         Assert.Equal("tempdb", cn.DefaultDatabase)
         cn.DefaultDatabase = "master"
         Assert.Equal("master", cn.DefaultDatabase)
@@ -80,7 +62,7 @@ Public Class AdoDbTests
     <Fact>
     Public Sub WrongPasswordLeavesTheServersErrorInErrors()
         Dim cn As New ADOConnection()
-        Dim number As Integer = ErrorNumberOf(Sub() cn.Open("Provider=SQLOLEDB;Data Source=" & Server & ";User ID=sa;Password=wrong"))
+        Dim number As Integer = ErrorNumberOf(Sub() cn.Open("Provider=SQLOLEDB;Data Source=" & StandInServer & ";User ID=sa;Password=wrong"))
         Assert.Equal(-2147217873, number)
         Assert.Equal(CInt(ADOObjectStateEnum.adStateClosed), cn.State)
         Assert.Equal(1, cn.Errors.Count)
@@ -291,7 +273,7 @@ Public Class AdoDbTests
     <Fact>
     Public Sub ErrorsCarryADOsNumbers()
         Dim cn As New ADOConnection()
-        cn.Open(ConnectionString)
+        cn.Open(SaConnectionString)
         ' A statement the server refuses: ADO's number, the server's in NativeError.
         Assert.Equal(-2147217873, ErrorNumberOf(Sub() cn.Execute("SELECT * FROM " & NewName("missing"))))
         Assert.Equal(208, cn.Errors(0).NativeError)
@@ -341,7 +323,7 @@ Public Class AdoDbTests
         AddHandler cn.RollbackTransComplete, Sub(e As ADOError, ByRef status As ADOEventStatusEnum, pc As ADOConnection) log.Add("RollbackTransComplete")
         AddHandler cn.InfoMessage, Sub(e As ADOError, ByRef status As ADOEventStatusEnum, pc As ADOConnection) log.Add("InfoMessage " & e.Description)
         AddHandler cn.Disconnect, Sub(ByRef status As ADOEventStatusEnum, pc As ADOConnection) log.Add("Disconnect")
-        cn.Open(ConnectionString)
+        cn.Open(SaConnectionString)
         cn.BeginTrans()
         cn.Execute("CREATE TABLE " & table & " (ID INT)")
         cn.CommitTrans()

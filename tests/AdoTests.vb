@@ -37,16 +37,6 @@ Public Class AdoTests
         Return String.Join(",", result)
     End Function
 
-    Private Shared Function ErrorNumberOf(ByVal action As Action) As Integer
-        Err.Clear()
-        Try
-            action()
-        Catch ex As Exception
-            Return Err.Number
-        End Try
-        Return 0
-    End Function
-
     <Fact>
     Public Sub InMemoryRecordsetIsEditedAndClosed()
         Dim rs As ADORecordset = MakeRecordset()

@@ -18,12 +18,9 @@ Public Class ControlsTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         varForm.Dispose()
-        If varDatabase IsNot Nothing Then mtdExecute(conServer, "DROP DATABASE " & varDatabase)
+        If varDatabase IsNot Nothing Then mtdExecute(SaConnectionString, "DROP DATABASE " & varDatabase)
     End Sub
 
-    ' The SQL Server stand-in that build.sh starts (stubs/SqlServer) on SQLSERVER_PORT.
-    Private Shared ReadOnly conServer As String = "Server=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "14330") &
-        ";User ID=sa;Password=" & If(Environment.GetEnvironmentVariable("SQLSERVER_SA_PASSWORD"), "StandIn#1")
     Private varDatabase As String
 
     Private Shared Sub mtdExecute(ByVal parConnect As String, ParamArray parSql() As String)
@@ -38,8 +35,8 @@ Public Class ControlsTests
     ' A database of this test with the table Klanten (Anna, Bert, Bas); gives its connection string.
     Private Function mtdDatabase() As String
         varDatabase = "ctl" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        mtdExecute(conServer, "CREATE DATABASE " & varDatabase)
-        Dim strConnect As String = conServer & ";Database=" & varDatabase
+        mtdExecute(SaConnectionString, "CREATE DATABASE " & varDatabase)
+        Dim strConnect As String = SaConnectionString & ";Database=" & varDatabase
         mtdExecute(strConnect, "CREATE TABLE Klanten (ID int PRIMARY KEY, Naam nvarchar(50))",
                    "INSERT INTO Klanten VALUES (1, 'Anna')", "INSERT INTO Klanten VALUES (2, 'Bert')", "INSERT INTO Klanten VALUES (3, 'Bas')")
         Return strConnect

@@ -8,13 +8,11 @@ Imports Xunit
 ''' </summary>
 Public Class DatabaseTests
 
-    Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "14330")
-    Private Shared ReadOnly SaPassword As String = If(Environment.GetEnvironmentVariable("SQLSERVER_SA_PASSWORD"), "StandIn#1")
     Private Const KeyAdministraties As String = clsMtdConstants.conStringFendaVelPreFolder & "Administraties"
 
     ''' <summary>Runs setup statements as sa, beginning in master.</summary>
     Private Shared Sub RunAsSa(ParamArray statements() As String)
-        Using cn As New SqlConnection("Server=" & Server & ";User ID=sa;Password=" & SaPassword & ";Database=master")
+        Using cn As New SqlConnection(SaConnectionString & ";Database=master")
             cn.Open()
             For Each sql As String In statements
                 Using cmd As New SqlCommand(sql, cn)
@@ -23,10 +21,6 @@ Public Class DatabaseTests
             Next
         End Using
     End Sub
-
-    Private Shared Function NewName(prefix As String) As String
-        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
 
     <Fact>
     Public Sub UserExistsFlagsCurrentOtherAndMasterDatabase()
@@ -37,7 +31,7 @@ Public Class DatabaseTests
             ' The current database is matched without regard to case.
             Assert.Equal(clsMtdDatabase.enmDbUserExists.encDbUserExistsInCurrentDB Or clsMtdDatabase.enmDbUserExists.encDbUserExistsInOtherDB Or
                          clsMtdDatabase.enmDbUserExists.encDbUserExistsInMaster,
-                         New clsMtdDatabase().mtdUserExists(Server, current.ToUpper(), True, "sa", SaPassword, login))
+                         New clsMtdDatabase().mtdUserExists(StandInServer, current.ToUpper(), True, "sa", SaPassword, login))
         Finally
             RunAsSa("DROP USER " & login, "DROP DATABASE " & current, "DROP DATABASE " & other, "DROP LOGIN " & login)
         End Try
@@ -52,8 +46,8 @@ Public Class DatabaseTests
         Try
             Dim db As New clsMtdDatabase
             ' tempdb is a standard database, so it does not count as another database.
-            Assert.Equal(clsMtdDatabase.enmDbUserExists.encDbUserExistsInCurrentDB, db.mtdUserExists(Server, current, True, "sa", SaPassword, login))
-            Assert.Equal(CType(0, clsMtdDatabase.enmDbUserExists), db.mtdUserExists(Server, current, True, "sa", SaPassword, loner))
+            Assert.Equal(clsMtdDatabase.enmDbUserExists.encDbUserExistsInCurrentDB, db.mtdUserExists(StandInServer, current, True, "sa", SaPassword, login))
+            Assert.Equal(CType(0, clsMtdDatabase.enmDbUserExists), db.mtdUserExists(StandInServer, current, True, "sa", SaPassword, loner))
         Finally
             RunAsSa("USE tempdb", "DROP USER " & login, "DROP DATABASE " & current, "DROP LOGIN " & login, "DROP LOGIN " & loner)
         End Try
@@ -62,7 +56,7 @@ Public Class DatabaseTests
     <Fact>
     Public Sub UserExistsWithAWrongPasswordFailsTheLogin()
         Dim ex As SqlException = Assert.Throws(Of SqlException)(
-            Function() New clsMtdDatabase().mtdUserExists(Server, "master", True, "sa", SaPassword & "x", "sa"))
+            Function() New clsMtdDatabase().mtdUserExists(StandInServer, "master", True, "sa", SaPassword & "x", "sa"))
         Assert.Equal(18456, ex.Number)
     End Sub
 
