@@ -243,6 +243,46 @@ Public Class AdoDbTests
         cn.Close()
     End Sub
 
+    ''' <summary>
+    ''' A client recordset of a command with a placeholder: reading the command's schema must not
+    ''' leave the session in SET FMTONLY, so the edit reaches the table.
+    ''' </summary>
+    <Fact>
+    Public Sub ClientRecordsetOfACommandWithAPlaceholderWritesItsEdit()
+        Dim table As String = NewName("cpr")
+        Dim cn As ADOConnection = OpenWithTable(table, "a", "b")
+        Dim cmd As New ADOCommand()
+        cmd.ActiveConnection = cn
+        cmd.CommandText = "SELECT * FROM " & table & " WHERE ID >= ?"
+        cmd.Parameters.Append(cmd.CreateParameter("ID", ADODataTypeEnum.adInteger, ADOParameterDirectionEnum.adParamInput, 0, 2))
+        Dim rs As New ADORecordset()
+        rs.CursorLocation = ADOCursorLocationEnum.adUseClient
+        rs.Open(cmd, Nothing, ADOCursorTypeEnum.adOpenStatic, ADOLockTypeEnum.adLockOptimistic)
+        rs.Fields("Name").Value = "B"
+        rs.Update()
+        Assert.Equal("a;B", Rows(cn, "SELECT Name FROM " & table & " ORDER BY ID"))
+        rs.Close()
+        cn.Close()
+    End Sub
+
+    ''' <summary>Resync adAffectCurrent refreshes the current record only, then moves to the first.</summary>
+    <Fact>
+    Public Sub ResyncOfTheCurrentRecordRefreshesThatRecord()
+        Dim table As String = NewName("rsc")
+        Dim cn As ADOConnection = OpenWithTable(table, "a", "b", "c")
+        Dim rs As New ADORecordset()
+        rs.CursorLocation = ADOCursorLocationEnum.adUseClient
+        rs.Open("SELECT * FROM " & table & " ORDER BY ID", cn, ADOCursorTypeEnum.adOpenStatic, ADOLockTypeEnum.adLockOptimistic)
+        rs.Move(2)
+        cn.Execute("UPDATE " & table & " SET Name = UPPER(Name)")
+        rs.Resync(ADOAffectEnum.adAffectCurrent)
+        Assert.Equal("a", rs.Fields("Name").Value)
+        rs.MoveLast()
+        Assert.Equal("C", rs.Fields("Name").Value)
+        rs.Close()
+        cn.Close()
+    End Sub
+
     <Fact>
     Public Sub TransactionRollsBackACommandAndARecordsetAndCommits()
         Dim table As String = NewName("trn")

@@ -545,4 +545,51 @@ Public Class ControlsTests
         Assert.Equal(0, de.Recordsets.Count)
     End Sub
 
+    ' Job 6: a command run again with a new input value gives the rows for that value; closing the
+    ' old recordset copies back only what the command returns.
+    <Fact>
+    Public Sub DataEnvironmentCommandRunAgainTakesItsNewParameterValue()
+        Dim de As New KlantenOmgeving(mtdDatabase())
+        de.KlantenVanaf(2)
+        de.KlantenVanaf(1)
+        Assert.Equal(3, de.Recordsets("KlantenVanaf").RecordCount)
+        de.Dispose()
+    End Sub
+
+    ' Raises a drag event on a control as the windowing system does.
+    Private Shared Sub mtdDrag(ByVal parControl As Control, ByVal parStep As String, ByVal e As DragEventArgs)
+        GetType(Control).GetMethod(parStep, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(parControl, {e})
+    End Sub
+
+    ' Text dragged onto an Adodc with OLEDropMode manual: OLEDragOver is handed the effects that the
+    ' source allows, so the usual handler accepts a copy.
+    <Fact>
+    Public Sub AdodcOLEDragOverIsHandedTheAllowedEffects()
+        Dim dc As New VB6Adodc() With {.OLEDropMode = VBRUN.OLEDropConstants.vbOLEDropManual}
+        mtdShow(dc)
+        AddHandler dc.OLEDragOver, Sub(ByRef Data, ByRef Effect, ByRef Button, ByRef Shift, ByRef X, ByRef Y, ByRef State) Effect = vbDropEffects.vbDropEffectCopy And Effect
+        Dim e As New DragEventArgs(New DataObject("Anna"), 0, 0, 0, DragDropEffects.Copy Or DragDropEffects.Move, DragDropEffects.None)
+        mtdDrag(dc, "OnDragEnter", e)
+        Assert.Equal(DragDropEffects.Copy, e.Effect)
+    End Sub
+
+    ' A classic drag (the source control itself) onto a DataList whose drops are on raises its
+    ' DragOver and DragDrop with that control and the place in twips, not the OLE events.
+    <Fact>
+    Public Sub DataListRaisesDragOverAndDragDropForAClassicDrag()
+        Dim lst As New VB6DataList() With {.OLEDropMode = VBRUN.OLEDropConstants.vbOLEDropManual}
+        Dim txt As New TextBox() With {.Top = 120}
+        mtdShow(lst, txt)
+        Dim lstSeen As New List(Of String)
+        AddHandler lst.DragOver, Sub(Source, X, Y, State) lstSeen.Add(String.Format("over {0} {1} {2} {3}", Source Is txt, X, Y, State))
+        AddHandler lst.DragDrop, Sub(Source, X, Y) lstSeen.Add(String.Format("drop {0} {1} {2}", Source Is txt, X, Y))
+        AddHandler lst.OLEDragDrop, Sub(ByRef Data, ByRef Effect, ByRef Button, ByRef Shift, ByRef X, ByRef Y) lstSeen.Add("OLEDragDrop")
+        Dim p As Point = lst.PointToScreen(New Point(10, 20))
+        Dim e As New DragEventArgs(New DataObject(txt), 0, p.X, p.Y, DragDropEffects.Copy Or DragDropEffects.Move, DragDropEffects.None)
+        mtdDrag(lst, "OnDragOver", e)
+        Assert.NotEqual(DragDropEffects.None, e.Effect)
+        mtdDrag(lst, "OnDragDrop", e)
+        Assert.Equal({"over True 150 300 2", "drop True 150 300"}, lstSeen)
+    End Sub
+
 End Class

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Reflection
+Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 Imports NorraDex
 Imports Xunit
@@ -327,6 +328,18 @@ Public Class NorraDexTests
             Assert.Equal("Ring", varGelezen.prpOmschrijvingGet)
             Assert.False(varGelezen.mtdGWayArtikelReadNext())
             Assert.Contains("Omzet hoog;1", varGelezen.mtdGWayArtikelomzetgroepLijst())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ArtikelExtraVeldOpNaamViaEenVariant()
+        Using varGw As clsGWayFendaVel = mtdOpenen("Job4c")
+            Dim varArtikel As New clsGWArtikel()
+            Dim varVariant As IntPtr = Marshal.AllocHGlobal(24)
+            Marshal.GetNativeVariantForObject(0.5, varVariant)
+            varArtikel.mtdExtraVeldDataOpNaamSetVariantPtr("Gewicht") = varVariant
+            Marshal.FreeHGlobal(varVariant)
+            Assert.Equal(0.5, varArtikel.mtdExtraVeldDataOpNaamGet("Gewicht"))
         End Using
     End Sub
 

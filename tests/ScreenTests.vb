@@ -288,6 +288,24 @@ Public Class ScreenTests
                End Sub)
     End Sub
 
+    ''' <summary>Taking a window with no application chosen ends in the caller's message alone.</summary>
+    <Fact>
+    Public Sub ApplicationWindowTakenWithNothingChosenGivesOnlyTheCallersMessage()
+        mtdSta(Sub()
+                   Using frm As New frmScrMain, tmr = mtdDrive(parApp:=Sub(f)
+                                                                            Try
+                                                                                CType(mtdMember(f, "btnTakeScreenshot"), Button).PerformClick()
+                                                                            Catch ex As Exception
+                                                                                varMessages.Add(ex.Message)
+                                                                                f.Close()
+                                                                            End Try
+                                                                        End Sub)
+                       CType(mtdMember(frm, "mnuScreenShotSelectAppToFile"), MenuItem).PerformClick()
+                   End Using
+                   Assert.Equal({"Er is niets geselecteerd."}, varMessages)
+               End Sub)
+    End Sub
+
     <Fact>
     Public Sub TimedMenuMailsTheWholeScreenAfterTenSeconds()
         mtdSta(Sub()

@@ -1046,7 +1046,7 @@ Public Class ADOCommand
         For i As Integer = 0 To Parameters.Count - 1
             ' Values are copied by position, so both collections must be in the same order,
             ' with at least as many provider entries.
-            Parameters(i).Value = ADOHelpers.ToVB6VariantType(Command.Parameters(i).Value)
+            If Command.Parameters(i).Direction <> ParameterDirection.Input Then Parameters(i).Value = ADOHelpers.ToVB6VariantType(Command.Parameters(i).Value)
         Next
     End Sub
 

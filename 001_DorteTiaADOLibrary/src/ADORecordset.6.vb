@@ -698,7 +698,8 @@ Partial Public Class ADORecordset
         ' loop on each row and update it or create a new one
         Select Case affectRecords
             Case ADOAffectEnum.adAffectCurrent
-                ResyncRow(cmd, da, CurrentCursorRow, sDT)
+                ' A server cursor holds its current record in its buffer row.
+                ResyncRow(cmd, da, If(IsServerCursor(), CurrentCursorRow, CurrentDataViewRow.Row), sDT)
 
             Case ADOAffectEnum.adAffectGroup
                 For i As Integer = 0 To DataView.Count - 1

@@ -493,9 +493,9 @@ Public Class clsGWArtikel
         End Set
     End Property
 
-    Public WriteOnly Property mtdExtraVeldDataOpNaamSetVariantPtr(ByVal parIndex As Integer) As IntPtr
+    Public WriteOnly Property mtdExtraVeldDataOpNaamSetVariantPtr(ByVal parNaam As String) As IntPtr
         Set(ByVal value As IntPtr)
-            mtdExtraVeldDataOpNaamSet(parIndex, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(value))
+            mtdExtraVeldDataOpNaamSet(parNaam, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(value))
         End Set
     End Property
 

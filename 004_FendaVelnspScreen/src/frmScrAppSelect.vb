@@ -62,8 +62,8 @@ Public Class frmScrAppSelect
     End Sub
 
     Private Sub btnTakeScreenshot_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTakeScreenshot.Click
-        ' Rechthoek van het hoofdvenster van de gekozen applicatie
-        varRectangle = clsMtdWindow.mtdWindowRectangleGet(CType(lstApps.SelectedItem, System.Diagnostics.Process).MainWindowHandle)
+        ' Rechthoek van het hoofdvenster van de gekozen applicatie (leeg als er niets gekozen is)
+        If lstApps.SelectedItem IsNot Nothing Then varRectangle = clsMtdWindow.mtdWindowRectangleGet(CType(lstApps.SelectedItem, System.Diagnostics.Process).MainWindowHandle)
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
 End Class

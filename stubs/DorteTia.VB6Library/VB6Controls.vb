@@ -440,19 +440,37 @@ Namespace DorteTia.VB6Library
             DispatchEvent(ctrl, "OLECompleteDrag", resultEffects)
         End Sub
 
+        ''' <summary>OLEDragOver is handed the effects that the source allows; a classic drag raises DragOver and may drop.</summary>
         Public Shared Sub DispatchOLEDragOverEvent(ByVal ctrl As Control, ByVal e As DragEventArgs, ByVal state As VBRUN.DragOverConstants)
             Dim p As Drawing.Point = If(e.Data Is Nothing, Drawing.Point.Empty, ctrl.PointToClient(New Drawing.Point(e.X, e.Y)))
-            Dim args As Object() = {New VB6DataObject(e.Data), CInt(e.Effect), MouseButton(Control.MouseButtons), ShiftState(), FromPixelX(ctrl, p.X, False), FromPixelY(ctrl, p.Y, False, False), CShort(state)}
+            Dim source As Control = DraggedControl(e.Data)
+            If source IsNot Nothing Then
+                DispatchEvent(ctrl, "DragOver", source, FromPixelX(ctrl, p.X, False), FromPixelY(ctrl, p.Y, False, False), CShort(state))
+                e.Effect = e.AllowedEffect
+                Return
+            End If
+            Dim args As Object() = {New VB6DataObject(e.Data), CInt(e.AllowedEffect), MouseButton(Control.MouseButtons), ShiftState(), FromPixelX(ctrl, p.X, False), FromPixelY(ctrl, p.Y, False, False), CShort(state)}
             DispatchEvent(ctrl, "OLEDragOver", args)
             e.Effect = CType(CInt(args(1)), DragDropEffects)
         End Sub
 
         Public Shared Sub DispatchOLEDragDropEvent(ByVal ctrl As Control, ByVal e As DragEventArgs)
             Dim p As Drawing.Point = ctrl.PointToClient(New Drawing.Point(e.X, e.Y))
+            Dim source As Control = DraggedControl(e.Data)
+            If source IsNot Nothing Then
+                DispatchEvent(ctrl, "DragDrop", source, FromPixelX(ctrl, p.X, False), FromPixelY(ctrl, p.Y, False, False))
+                Return
+            End If
             Dim args As Object() = {New VB6DataObject(e.Data), CInt(e.Effect), MouseButton(Control.MouseButtons), ShiftState(), FromPixelX(ctrl, p.X, False), FromPixelY(ctrl, p.Y, False, False)}
             DispatchEvent(ctrl, "OLEDragDrop", args)
             e.Effect = CType(CInt(args(1)), DragDropEffects)
         End Sub
+
+        ''' <summary>The control that a classic drag (StartDragDrop) carries, or Nothing for OLE data.</summary>
+        Private Shared Function DraggedControl(ByVal data As IDataObject) As Control
+            If data Is Nothing Then Return Nothing
+            Return data.GetFormats().Select(Function(f) TryCast(data.GetData(f), Control)).FirstOrDefault(Function(c) c IsNot Nothing)
+        End Function
 
         ''' <summary>With OLEDragMode automatic (1), dragging with the left button starts an OLE drag.</summary>
         Public Shared Sub CheckAutomaticOLEDrag(ByVal ctrl As Control, ByVal mode As VBRUN.OLEDragConstants, ByVal e As MouseEventArgs)

@@ -161,10 +161,14 @@ Partial Friend Class TdsSession
                     For Each p In params.Skip(2)
                         vars(p.Name) = p.Value
                     Next
+                    ' SET options made inside sp_executesql end with it, as on SQL Server.
+                    Dim savedRowCount As Integer = RowCountLimit, savedFmtOnly As Boolean = FmtOnly, savedBrowse As Boolean = Browse
                     Try
                         RunBatch(CStr(params(0).Value), vars, TokenDoneInProc)
                     Catch ex As ProcedureReturn
                         status = ex.Value
+                    Finally
+                        RowCountLimit = savedRowCount : FmtOnly = savedFmtOnly : Browse = savedBrowse
                     End Try
                     For Each p In params.Skip(2)
                         If p.Output Then p.Value = vars(p.Name)
