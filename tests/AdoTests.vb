@@ -115,6 +115,15 @@ Public Class AdoTests
     End Sub
 
     <Fact>
+    Public Sub VB6BookmarksCompareWithNothingOnTheLeft()
+        Dim row As DataRow = New DataTable().NewRow()
+        Dim bmLeeg As VB6Bookmark = Nothing
+        Assert.False(bmLeeg = New VB6Bookmark(row))
+        Assert.True(bmLeeg <> New VB6Bookmark(row))
+        GC.KeepAlive(row)
+    End Sub
+
+    <Fact>
     Public Sub FindFilterAndSortSelectAndOrderRecords()
         Dim rs As ADORecordset = MakeRecordset()
         rs.MoveFirst()

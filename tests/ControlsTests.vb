@@ -299,6 +299,22 @@ Public Class ControlsTests
         Assert.Equal(4, cbo.Items.Count)
     End Sub
 
+    ' Job 3: a click on the text of a DataCombo inside a panel, on a form away from the screen's
+    ' corner, is in the text area (1).
+    <Fact>
+    Public Sub DataComboClickTellsTheAreaUnderThePointer()
+        Dim cbo As New VB6DataCombo()
+        Dim pnl As New Panel() With {.Left = 20, .Top = 40}
+        pnl.Controls.Add(cbo)
+        varForm.StartPosition = FormStartPosition.Manual : varForm.Location = New Point(300, 200)
+        mtdShow(pnl)
+        Dim shtArea As Short = -1
+        AddHandler cbo.Click, Sub(ByRef a As Short) shtArea = a
+        Cursor.Position = cbo.PointToScreen(New Point(5, 5))
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(cbo, {EventArgs.Empty})
+        Assert.Equal(1S, shtArea)
+    End Sub
+
     ' Job 4: the DataList fills the same way; with nothing selected BoundText is ""; the bound
     ' field selects on every move and a new selection is written back on Leave.
     <Fact>
@@ -368,6 +384,19 @@ Public Class ControlsTests
                              End Sub
         bc.Add(objKlant, "Naam", "Bestaatniet")
         Assert.NotEqual(0, intError)
+    End Sub
+
+    ' Job 5: a BindingCollection whose DataSource is set to Nothing leaves the recordset alone.
+    <Fact>
+    Public Sub BindingCollectionLetsGoOfItsOldRecordset()
+        Dim rs As ADORecordset = mtdKlanten("Anna", "Bert")
+        Dim objKlant As New Klant()
+        Dim bc As New VB6BindingCollection()
+        bc.DataSource = rs
+        bc.Add(objKlant, "Naam", "Naam")
+        bc.DataSource = Nothing
+        rs.MoveNext()
+        Assert.Equal("Anna", objKlant.Naam)
     End Sub
 
     ' Job 7: an Adodc of a control array (Adodc1_2) whose events a form handles by index: each
@@ -488,6 +517,17 @@ Public Class ControlsTests
         Assert.Equal(1, dc.Recordset.RecordCount)
         Assert.Equal("Berend", txtNaam.Text)
         Assert.Null(strError)
+    End Sub
+
+    ' Job 1 on a database: CommandType adCmdTable opens a table whose name holds a space.
+    <Fact>
+    Public Sub AdodcOpensItsRecordSourceAsItsCommandType()
+        Dim strConnect As String = mtdDatabase()
+        mtdExecute(strConnect, "CREATE TABLE [Oude klanten] (ID int, Naam nvarchar(50))", "INSERT INTO [Oude klanten] VALUES (1, 'Cor')")
+        Dim dc As New VB6Adodc() With {.ConnectionString = strConnect, .RecordSource = "Oude klanten", .CommandType = ADOCommandTypeEnum.adCmdTable}
+        AddHandler dc.Error, Sub(n, ByRef d, sc, src, hf, hc, ByRef c) c = True
+        mtdShow(dc)
+        Assert.Equal("Cor", dc.Recordset.Fields("Naam").Value)
     End Sub
 
     ' A data environment as the designer makes one: a connection, commands with parameters and

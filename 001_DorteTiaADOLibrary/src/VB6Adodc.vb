@@ -347,7 +347,7 @@ Partial Public Class VB6Adodc
         Recordset.MaxRecords = MaxRecords
 
         ' open the Recordset object
-        Recordset.Open(RecordSource, cnn, ADOCursorTypeEnum.adOpenUnspecified, ADOLockTypeEnum.adLockUnspecified, -1)
+        Recordset.Open(RecordSource, cnn, ADOCursorTypeEnum.adOpenUnspecified, ADOLockTypeEnum.adLockUnspecified, CommandType)
         ' The error path also resets this flag, so a failed open never leaves events muted.
         IgnoreRecordsetEvents = False
 
@@ -376,6 +376,8 @@ refreshWithError:
         IgnoreRecordsetEvents = False
         ' No restore prompt here, because no record is being edited while opening.
         ShowError(False)
+        ' A Connection that no open Recordset holds is closed, or nothing would reach it again.
+        If cnn IsNot Nothing AndAlso (m_Recordset Is Nothing OrElse m_Recordset.State = 0) AndAlso cnn.State <> 0 Then cnn.Close()
 
     End Sub
 

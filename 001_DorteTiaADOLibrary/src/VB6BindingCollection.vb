@@ -133,7 +133,10 @@ Public Class VB6BindingCollection : Implements IEnumerable
             ' At design time only the source is stored; no recordset is attached and no
             ' controls are filled.
             If Not VB6Utils.IsDesignMode() Then
-                If value Is Nothing Then Exit Property
+                If value Is Nothing Then
+                    Recordset = Nothing
+                    Exit Property
+                End If
                 Recordset = TryCast(value.UnderlyingRecordset, ADORecordset)
                 UpdateControls()
             End If

@@ -59,6 +59,8 @@ Public Class VB6Bookmark
 
 	' comparison operator
 	Public Shared Operator =(ByVal bm1 As VB6Bookmark, ByVal bm2 As VB6Bookmark) As Boolean
+		' Nothing on the left compares as a bookmark whose row is gone.
+		If bm1 Is Nothing Then Return bm2 Is Nothing OrElse bm2.CompareTo(Nothing) = 0
 		Return bm1.CompareTo(bm2) = 0
 	End Operator
 

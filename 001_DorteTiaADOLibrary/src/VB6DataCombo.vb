@@ -461,14 +461,14 @@ Public Class VB6DataCombo
     ''' <summary>
     ''' The pointer below the control's bottom gives 2. Otherwise, a pointer within one
     ''' scrollbar width of the right edge gives 0, and anywhere else gives 1. For example, with
-    ''' Right at 200 and a scrollbar width of 17, any X above 183 gives 0.
+    ''' a width of 200 and a scrollbar width of 17, any X above 183 gives 0.
     ''' </summary>
     Private Function GetMouseArea() As Short
-        Dim pos As Point = Control.MousePosition
+        Dim pos As Point = PointToClient(Control.MousePosition)
         Dim mouseArea As Integer = 1
-        If pos.Y > Bounds.Bottom Then
+        If pos.Y > Height Then
             mouseArea = 2
-        ElseIf pos.X > Bounds.Right - SystemInformation.VerticalScrollBarWidth Then
+        ElseIf pos.X > Width - SystemInformation.VerticalScrollBarWidth Then
             mouseArea = 0
         End If
         Return CShort(mouseArea)

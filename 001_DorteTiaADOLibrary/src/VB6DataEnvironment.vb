@@ -189,6 +189,8 @@ Public Class VB6DataEnvironment
         command.CommandType = CType(commandType, ADOCommandTypeEnum)
         ' Set the timeout for the execution of the command.
         If commandTimeout <> -1 Then command.CommandTimeout = commandTimeout
+        ' Set whether the command is to be prepared.
+        command.Prepared = prepared
         ' Add the name of the command in the Commands collection.
         Commands.Add(name, command)
         Return command
