@@ -420,6 +420,37 @@ Public Class NorraDexTests
             Assert.Throws(Of InvalidOperationException)(Sub() varGw.mtdGWayJpAanmaken(#1/1/2024#, 8000, "X", "Geen dagboek"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub V612ViaVariantsGeeftDeGatewayFoutDoor()
+        Using varGw As clsGWayFendaVel = mtdOpenen("Job7b")
+            varGw.mtdGWayJpAanmaken(#1/1/2024#, 1000, "K-1", "Kas")
+            Assert.Throws(Of InvalidOperationException)(Sub() varGw.mtdGWayJpRegelToevoegenV612VariantPtr(9999, "Onbekend", 1D, 0D, IntPtr.Zero, IntPtr.Zero))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MarkeringViaEenVariantGeeftDeGatewayFoutDoor()
+        Using varGw As clsGWayFendaVel = mtdOpenen("Job7c")
+            Dim varVariant As IntPtr = Marshal.AllocHGlobal(24)
+            Marshal.GetNativeVariantForObject(CInt(enmGWayMarkering.encGWayMarkeringVraag), varVariant)
+            Dim varFout As Exception = Record.Exception(Sub() varGw.mtdMarkeringInstellenVariantPtr(varVariant))
+            Marshal.FreeHGlobal(varVariant)
+            Assert.Contains("geen journaalpost", Assert.IsType(Of InvalidOperationException)(varFout).Message)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InkoopOrderViaEenVariantGeeftDeGatewayFoutDoor()
+        Using varGw As clsGWayFendaVel = mtdOpenen("Job7d")
+            varGw.mtdGWayAdmiSluiten()
+            Dim varVariant As IntPtr = Marshal.AllocHGlobal(24)
+            Marshal.GetNativeVariantForObject(0, varVariant)
+            Dim varFout As Exception = Record.Exception(Function() varGw.mtdGWayInkoopOrderByNummerGetVariantPtr(1, varVariant))
+            Marshal.FreeHGlobal(varVariant)
+            Assert.Contains("geen administratie", Assert.IsType(Of InvalidOperationException)(varFout).Message)
+        End Using
+    End Sub
 End Class
 
 ''' <summary>

@@ -19,7 +19,9 @@ Friend Module Support
 		If Not _ReferenceInitialized Then
 			Dim currentDomain As AppDomain = AppDomain.CurrentDomain
 			' The handler is registered before the first load, so later requests for dependent
-			' assemblies that fail normal probing are also served from the install folder.
+			' assemblies that fail normal probing are also served from the install folder. A call
+			' repeated after a failure first removes the handler the failed call added.
+			RemoveHandler currentDomain.AssemblyResolve, AddressOf FindAssemblyHandler
 			AddHandler currentDomain.AssemblyResolve, AddressOf FindAssemblyHandler
 			Dim resolveArgs As ResolveEventArgs = New ResolveEventArgs(_AssemblyName)
 			' Called directly to fill the install folder and load the main assembly up front. The
@@ -64,8 +66,8 @@ Friend Module Support
 				If fendaVelKey IsNot Nothing Then
 					Dim versionPattern As Regex
 					Dim subKeyNames As String() = fendaVelKey.GetSubKeyNames()
-					' Only subkeys ending in "v" plus digits count as versions.
-					versionPattern = New Regex("(v\d+)$")
+					' Only subkeys named "v" plus digits count as versions.
+					versionPattern = New Regex("^(v\d+)$")
 					For index As Integer = 0 To fendaVelKey.SubKeyCount - 1
 						Dim previousVersion As Integer
 						Dim versionKey As RegistryKey
@@ -90,7 +92,9 @@ Friend Module Support
 										End If
 									End If
 								Finally
-									versionKey.Close()
+									If versionKey IsNot Nothing Then
+										versionKey.Close()
+									End If
 								End Try
 							End If
 						End If

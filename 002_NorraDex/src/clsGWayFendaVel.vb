@@ -17,7 +17,7 @@ Public Class clsGWayFendaVel
             Catch ex As Exception
                 ' Reflection wraps anything the gateway throws in a TargetInvocationException.
                 ' Rethrowing the inner exception gives the caller the gateway's own exception and
-                ' message. This pattern repeats in every forwarding member below.
+                ' message. This pattern repeats in every member below that invokes the gateway.
                 Throw ex.InnerException
             End Try
         End Get
@@ -188,7 +188,8 @@ Public Class clsGWayFendaVel
             ' omitted rather than as an empty value.
             mtdGWayJpRegelToevoegenV612(parGrootboekNummer, parOmschrijving, parDebetBedrag, parCreditBedrag, If(parFactuurNummerID = 0, System.Reflection.Missing.Value, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(parFactuurNummerID)), If(KostenPlaatsenID = 0, System.Reflection.Missing.Value, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(KostenPlaatsenID)))
         Catch ex As Exception
-            Throw ex.InnerException
+            ' The member called above has already unwrapped the gateway's exception.
+            Throw
         End Try
     End Sub
 
@@ -224,7 +225,8 @@ Public Class clsGWayFendaVel
         Try
             mtdMarkeringInstellen(System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(parMarkering))
         Catch ex As Exception
-            Throw ex.InnerException
+            ' The member called above has already unwrapped the gateway's exception.
+            Throw
         End Try
     End Sub
 
@@ -971,7 +973,8 @@ Public Class clsGWayFendaVel
         Try
             Return mtdGWayInkoopOrderByNummerGet(parOrderNummer, System.Runtime.InteropServices.Marshal.GetObjectForNativeVariant(parBackOrderVolgNummer))
         Catch ex As Exception
-            Throw ex.InnerException
+            ' The member called above has already unwrapped the gateway's exception.
+            Throw
         End Try
     End Function
 
