@@ -467,25 +467,41 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub NegativeOriginShiftsThePartWithoutShrinkingIt()
+    Public Sub NegativeOriginClipsThePart()
         mtdSta(Sub()
                    Using frmLeft = mtdMarker(0, 400, 60, 40, Color.Blue), frmTop = mtdMarker(700, 0, 60, 40, Color.Yellow)
                        Dim bmp As Bitmap = clsMtdScreen.mtdDesktopImagePartGet(-20, 400, 30, 10)
-                       Assert.Equal(New Size(30, 10), bmp.Size)
-                       mtdAssertColor(Color.Blue, bmp, 29, 9)
+                       Assert.Equal(New Size(10, 10), bmp.Size)
+                       mtdAssertColor(Color.Blue, bmp, 9, 9)
                        bmp = clsMtdScreen.mtdDesktopImagePartGet(700, -20, 30, 30)
-                       Assert.Equal(New Size(30, 30), bmp.Size)
-                       mtdAssertColor(Color.Yellow, bmp, 29, 29)
+                       Assert.Equal(New Size(30, 10), bmp.Size)
+                       mtdAssertColor(Color.Yellow, bmp, 29, 9)
                    End Using
                End Sub)
     End Sub
 
     <Fact>
-    Public Sub SizeIsClippedToTheWorkingAreaButThePositionIsNot()
+    Public Sub PartCaptureFreesTheScreenImage()
+        mtdSta(Sub()
+                   Dim lngBefore As Long = Process.GetCurrentProcess().WorkingSet64
+                   For intCount As Integer = 1 To 50
+                       clsMtdScreen.mtdDesktopImagePartGet(0, 0, 10, 10).Dispose()
+                   Next
+                   Assert.InRange(Process.GetCurrentProcess().WorkingSet64 - lngBefore, Long.MinValue, 100000000L)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SizeIsClippedToTheWorkingAreaAndAWindowPastTheEdgeToTheScreen()
         mtdSta(Sub()
                    Dim rctArea As Rectangle = Screen.PrimaryScreen.WorkingArea
                    Assert.Equal(New Size(rctArea.Width, rctArea.Height), clsMtdScreen.mtdDesktopImagePartGet(0, 0, 5000, 5000).Size)
-                   Assert.ThrowsAny(Of Exception)(Function() clsMtdScreen.mtdDesktopImagePartGet(100, 0, 5000, 50))
+                   Dim rctScreen As Rectangle = Screen.PrimaryScreen.Bounds
+                   Using frm = mtdMarker(rctScreen.Width - 30, rctScreen.Height - 20, 60, 40, Color.Blue)
+                       Dim bmp As Bitmap = clsMtdScreen.mtdWindowImageGet(frm.Handle)
+                       Assert.Equal(New Size(30, 20), bmp.Size)
+                       mtdAssertColor(Color.Blue, bmp, 29, 19)
+                   End Using
                End Sub)
     End Sub
 

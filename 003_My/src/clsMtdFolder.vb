@@ -111,7 +111,11 @@ Public Class clsMtdFolder
         Dim b_OK As Boolean = True
 
         objDirInfoPath = New DirectoryInfo(parFolderName)
-        objDirInfoArrayMap = objDirInfoPath.GetDirectories()
+        Try
+            objDirInfoArrayMap = objDirInfoPath.GetDirectories()
+        Catch
+            Return False
+        End Try
 
         ' Mappen doorlopen.
         If (objDirInfoArrayMap.GetLength(0)) > 0 Then

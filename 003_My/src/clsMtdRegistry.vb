@@ -245,7 +245,7 @@ Public Class clsMtdRegistry
         'HKEY_PERFORMANCE_DATA (hidden) Info on current performance statistics of your PC  HKEY_PERFORMANCE_DATA\  
         'HKEY_USERS Info on all the current users of your PC  HKEY_USERS\
         Dim bseWindowsRegistryBaseKey As Microsoft.Win32.RegistryKey = Nothing
-        Dim bseRegistrykey2 As Microsoft.Win32.RegistryKey
+        Dim bseRegistrykey2 As Microsoft.Win32.RegistryKey = Nothing
         Dim blnKeyChangeable As Boolean = False
         Dim intErrorNumber As Integer = 0
 
@@ -290,6 +290,7 @@ Public Class clsMtdRegistry
         Catch
             ' Any failure, for example missing write access to LocalMachine, is reported only as
             ' False.
+            If bseRegistrykey2 IsNot Nothing Then bseRegistrykey2.Close()
             Return False
         End Try
 
@@ -374,6 +375,7 @@ Public Class clsMtdRegistry
                 ' On first use of the list, the subkey is created and the value becomes entry 1.
                 bseRegistrykey2 = bseRegistrykey1.CreateSubKey(strRegistryPath)
                 bseRegistrykey2.SetValue(parRegistryBaseKey & "1", parValue)
+                bseRegistrykey2.Close()
                 Return True
             End If
 
@@ -424,12 +426,14 @@ Public Class clsMtdRegistry
             End If
 
             'Write back registry values
+            bseRegistrykey2.Close()
             bseRegistrykey1.DeleteSubKey(strRegistryPath)
             bseRegistrykey2 = bseRegistrykey1.CreateSubKey(strRegistryPath)
             For intPointer = 1 To UBound(lstrValues)
                 ' Entries are written back as the base key plus 1, 2, 3 and so on, without gaps.
                 bseRegistrykey2.SetValue(parRegistryBaseKey & CStr(intPointer), lstrValues(intPointer))
             Next
+            bseRegistrykey2.Close()
             Return True
 
         Catch
@@ -515,6 +519,7 @@ Public Class clsMtdRegistry
                     lstrValues(intPointer) = bseRegistrykey2.GetValue(strRegistryKey, "").ToString
                 End If
             Next
+            bseRegistrykey2.Close()
 
             Return clsMtdArray.mtdArrayEmptyRemove(lstrValues)
 

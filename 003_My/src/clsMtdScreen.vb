@@ -114,6 +114,7 @@ Public Class clsMtdScreen
             bapHDCSrc, 0, 0, bapTWidth, bapTHeight, SRCCOPY)
 
         bseGraphics.ReleaseHdc(bapHDCDest)
+        bseGraphics.Dispose()
         ' A DC obtained from GetDC must be released with the same window handle it was obtained
         ' for.
         ReleaseDC(bapHWndSrc, bapHDCSrc)
@@ -183,20 +184,22 @@ Public Class clsMtdScreen
         End If
 
         Dim bseRectanglePoint As Point
-        ' A negative Left or Top is moved to 0 without reducing the size, so the rectangle shifts
-        ' rather than being clipped. Left -10 with width 100 captures columns 0 to 99.
+        ' A negative Left or Top is moved to 0 and the size reduced by as much, so the rectangle
+        ' is clipped. Left -10 with width 100 captures columns 0 to 89.
         If parRectangle.Left < 0 Then
+            parRectangle.Width += parRectangle.Left
             bseRectanglePoint = New Point(0, parRectangle.Top)
             parRectangle.Location = bseRectanglePoint
         End If
 
         If parRectangle.Top < 0 Then
+            parRectangle.Height += parRectangle.Top
             bseRectanglePoint = New Point(parRectangle.Left, 0)
             parRectangle.Location = bseRectanglePoint
         End If
 
-        ' The size is limited to the primary working area, which excludes the taskbar, but the
-        ' position is not. Clone throws if the rectangle still reaches past the captured bitmap.
+        ' The size is limited to the primary working area, which excludes the taskbar. What still
+        ' reaches past the captured bitmap is cut off below.
         If parRectangle.Width > Screen.PrimaryScreen.WorkingArea.Width Then
             parRectangle.Width = Screen.PrimaryScreen.WorkingArea.Width
         End If
@@ -205,8 +208,10 @@ Public Class clsMtdScreen
             parRectangle.Height = Screen.PrimaryScreen.WorkingArea.Height
         End If
 
-        Dim bseBitmap As Bitmap = mtdDesktopImageGet()
-        Return bseBitmap.Clone(parRectangle, bseBitmap.PixelFormat)
+        Using bseBitmap As Bitmap = mtdDesktopImageGet()
+            parRectangle.Intersect(New Rectangle(Point.Empty, bseBitmap.Size))
+            Return bseBitmap.Clone(parRectangle, bseBitmap.PixelFormat)
+        End Using
 
     End Function
 
