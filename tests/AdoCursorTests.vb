@@ -189,6 +189,20 @@ Public Class AdoCursorTests
     End Sub
 
     <Fact>
+    Public Sub KeysetMaxRecordsIsResetWhenTheOpenFails()
+        MakeTable("CurKeysetMaxFail", True, "one", "two", "three")
+        Dim cn As ADOConnection = OpenConnection()
+        Try
+            ' The misspelt column makes the cursor's open fail.
+            Assert.ThrowsAny(Of Exception)(Sub() OpenServerRecordset(cn, "SELECT ID, Nme FROM CurKeysetMaxFail",
+                                                                    ADOCursorTypeEnum.adOpenKeyset, ADOLockTypeEnum.adLockOptimistic, 2))
+            Assert.Equal(3, ReadAll(cn.Execute("SELECT ID, Name FROM CurKeysetMaxFail")).Split(","c).Length)
+        Finally
+            cn.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ServerCursorWithoutKeyIsRefusedAndLeavesTheRecordsetClosed()
         MakeTable("CurNoKey", False, "one", "two")
         Dim cn As ADOConnection = OpenConnection()

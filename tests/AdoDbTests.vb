@@ -243,6 +243,26 @@ Public Class AdoDbTests
         cn.Close()
     End Sub
 
+    ''' <summary>A recordset of two tables, ordered, writes each change to its own table.</summary>
+    <Fact>
+    Public Sub JoinedRecordsetWithOrderByWritesToBothTables()
+        Dim table As String = NewName("jna"), other As String = NewName("jnb")
+        Dim cn As ADOConnection = OpenWithTable(table, "a", "b")
+        cn.Execute("CREATE TABLE " & other & " (Code INT PRIMARY KEY, Note NVARCHAR(30))")
+        cn.Execute("INSERT INTO " & other & " VALUES (7, 'x')")
+        Dim rs As New ADORecordset()
+        rs.CursorLocation = ADOCursorLocationEnum.adUseClient
+        rs.Open("SELECT ID, Name, Code, Note FROM " & table & " CROSS JOIN " & other & " ORDER BY ID", cn, ADOCursorTypeEnum.adOpenStatic, ADOLockTypeEnum.adLockBatchOptimistic)
+        rs.Fields("Name").Value = "A"
+        rs.Fields("Note").Value = "y"
+        rs.Update()
+        rs.UpdateBatch()
+        Assert.Equal("A;b", Rows(cn, "SELECT Name FROM " & table & " ORDER BY ID"))
+        Assert.Equal("y", Rows(cn, "SELECT Note FROM " & other))
+        rs.Close()
+        cn.Close()
+    End Sub
+
     ''' <summary>
     ''' A client recordset of a command with a placeholder: reading the command's schema must not
     ''' leave the session in SET FMTONLY, so the edit reaches the table.

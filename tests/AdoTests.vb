@@ -94,6 +94,24 @@ Public Class AdoTests
         Assert.Equal("ViaClone", rs.Fields("Name").Value)
     End Sub
 
+    ''' <summary>A static recordset over a table of its own moves by position.</summary>
+    <Fact>
+    Public Sub SetDataTableStaticRecordsetMovesByPosition()
+        Dim rs As New ADORecordset()
+        rs.CursorType = ADOCursorTypeEnum.adOpenStatic
+        rs.SetDataTable(MakeRecordset(3).DataTable.Copy())
+        rs.AbsolutePosition = 2
+        Assert.Equal(2, rs.AbsolutePosition)
+    End Sub
+
+    <Fact>
+    Public Sub SetDataTableAgainShowsTheNewTablesRows()
+        Dim rs As New ADORecordset()
+        rs.SetDataTable(MakeRecordset(3).DataTable.Copy())
+        rs.SetDataTable(MakeRecordset(5).DataTable.Copy())
+        Assert.Equal(5, rs.RecordCount)
+    End Sub
+
     <Fact>
     Public Sub BookmarksReturnToTheirRecordAndCompareByPosition()
         Dim rs As ADORecordset = MakeRecordset()
@@ -183,6 +201,14 @@ Public Class AdoTests
         Assert.Equal("1;Item1;1.5|2;Item2;3.0|", text.Replace(",", "."))
     End Sub
 
+    <Fact>
+    Public Sub GetRowsFromTheLastBookmarkReadsTheLastRecord()
+        Dim rs As ADORecordset = MakeRecordset()
+        Dim last As Object(,) = CType(rs.GetRows(-1, ADOBookmarkEnum.adBookmarkLast), Object(,))
+        Assert.Equal(1, last.GetLength(1))
+        Assert.Equal(5, last(0, 0))
+    End Sub
+
     <Theory>
     <InlineData(ADOPersistFormatEnum.adPersistADTG)>
     <InlineData(ADOPersistFormatEnum.adPersistXML)>
@@ -209,6 +235,36 @@ Public Class AdoTests
         Finally
             File.Delete(fileName)
         End Try
+    End Sub
+
+    <Serializable>
+    Private Class BuiltMarker
+        Public Shared Built As Boolean
+        <Runtime.Serialization.OnDeserialized>
+        Private Sub Done(ByVal context As Runtime.Serialization.StreamingContext)
+            Built = True
+        End Sub
+    End Class
+
+    ''' <summary>A binary file that holds no saved recordset is refused before anything in it is built.</summary>
+    <Fact>
+    Public Sub OpenOfAnotherBinaryFileBuildsNothingFromIt()
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "AdoTests-" & Guid.NewGuid().ToString("N") & ".dat")
+        Try
+            Using stream As New FileStream(fileName, FileMode.Create)
+                Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(stream, New BuiltMarker())
+            End Using
+            Assert.ThrowsAny(Of Exception)(Sub() Call New ADORecordset().Open(fileName))
+            Assert.False(BuiltMarker.Built)
+        Finally
+            File.Delete(fileName)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveToAMissingFolderThrowsTheFileError()
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "AdoTests-" & Guid.NewGuid().ToString("N"), "rs.dat")
+        Assert.Throws(Of DirectoryNotFoundException)(Sub() MakeRecordset().Save(fileName))
     End Sub
 
     <Fact>
@@ -290,9 +346,9 @@ Public Class AdoTests
         Assert.Equal("ree", stream.ReadText())
         stream.Position = 0
         Assert.Equal("one" & vbCrLf & "two" & vbCrLf & "three", stream.ReadText())
-        stream.Position = 3
+        stream.Position = 6
         stream.SetEOS()
-        Assert.Equal(3, stream.Size)
+        Assert.Equal(6, stream.Size)
 
         Dim fileName As String = Path.Combine(Path.GetTempPath(), "AdoTests-" & Guid.NewGuid().ToString("N") & ".txt")
         Try
@@ -318,6 +374,16 @@ Public Class AdoTests
         bytes.Position = 0
         bytes.CopyTo(copy, 4)
         Assert.Equal(4, copy.Size)
+    End Sub
+
+    <Fact>
+    Public Sub StreamReadsTextInItsUnicodeCharset()
+        Dim stream As New ADOStream()
+        stream.Open()
+        stream.Write(Text.Encoding.Unicode.GetBytes("abc"))
+        stream.Position = 0
+        Assert.Equal("a", stream.ReadText(1))
+        Assert.Equal("bc", stream.ReadText())
     End Sub
 
     <Fact>

@@ -717,10 +717,11 @@ Partial Public Class ADORecordset
                 Return Nothing
             End If
             ' read the result in a DataTable
-            Dim reader As DbDataReader = cmd.ExecuteReader
-            Dim table As DataTable = New DataTable()
-            table.Load(reader)
-            Return table
+            Using reader As DbDataReader = cmd.ExecuteReader
+                Dim table As DataTable = New DataTable()
+                table.Load(reader)
+                Return table
+            End Using
         End Using
     End Function
 
@@ -820,12 +821,13 @@ Partial Public Class ADORecordset
                 Me.CreateDbParameter(cmd, "@p4", DbType.Int32, , ParameterDirection.Input, numRows)
                 ' KeyInfo makes the reader expose key columns. The first fetch also fills the
                 ' cached schema.
-                Dim reader As DbDataReader = cmd.ExecuteReader(CommandBehavior.KeyInfo)
-                ' read the result in a DataTable
-                If Me.SchemaTable Is Nothing Then GetSchemaTable(Nothing, reader)
-                Dim table As DataTable = New DataTable()
-                table.Load(reader)
-                Return table
+                Using reader As DbDataReader = cmd.ExecuteReader(CommandBehavior.KeyInfo)
+                    ' read the result in a DataTable
+                    If Me.SchemaTable Is Nothing Then GetSchemaTable(Nothing, reader)
+                    Dim table As DataTable = New DataTable()
+                    table.Load(reader)
+                    Return table
+                End Using
             End If
         End Using
     End Function

@@ -766,7 +766,7 @@ Partial Public Class ADORecordset
                                                        ByVal increment As Integer) As Integer
 
         Dim parenthesisDepth As Integer = 0
-        While index >= 0 AndAlso index < tokens.Length - 1
+        While index + increment >= 0 AndAlso index + increment < tokens.Length
             index += increment
             If tokens(index) = "(" Then
                 parenthesisDepth += 1
@@ -825,7 +825,8 @@ Partial Public Class ADORecordset
         End Get
         Set(ByVal value As Integer)
             ADOTrace.TraceMethod(Me, value)
-            ADOHelpers.CheckNonNegative(value)
+            ' A page holds at least one record.
+            If value <= 0 Then ADOException.WrongArgument()
             Me.m_PageSize = value
 
         End Set

@@ -390,7 +390,7 @@ Partial Public Class ADORecordset
       table.ReadXmlSchema(stream)
       table.ReadXml(stream)
     Else
-      Dim formatter As New BinaryFormatter
+      Dim formatter As New BinaryFormatter With {.Binder = New RecordsetSaveHelper.SavedTypesBinder}
       table = CType(formatter.Deserialize(stream), DataTable)
     End If
     Return table
@@ -877,7 +877,7 @@ Partial Public Class ADORecordset
       If value <= 0 Then
         ' Can only be set to a convenient value
         ADOException.WrongArgument()
-      ElseIf IsKeysetOrStaticCursor() Then
+      ElseIf IsServerCursor() Then
         SqlServerCursorMove(ADOEventReasonEnum.adRsnMove, value, 0, True)
       Else
         SetRowIndex(value - 1, CType(0, ADOEventReasonEnum))

@@ -83,7 +83,7 @@ Partial Public Class ADORecordset
             ' A file opened here is closed. A caller's ADOStream stays open and is rewound for
             ' reading.
             If filename IsNot Nothing Then
-                fileStream.Close()
+                If fileStream IsNot Nothing Then fileStream.Close()
             Else
                 stream.Position = 0     ' Current position after writing must be zero.
             End If
@@ -116,9 +116,8 @@ Partial Public Class ADORecordset
             ElseIf start.Equals(1) OrElse start.Equals(ADOBookmarkEnum.adBookmarkFirst) Then
                 MoveFirst()
             ElseIf start.Equals(2) OrElse start.Equals(ADOBookmarkEnum.adBookmarkLast) Then
-                ' Moves past the last row.
+                ' Starts at the last row.
                 MoveLast()
-                MoveNext()
             Else
                 ' Any other start value is taken as a bookmark.
                 Bookmark = ADOHelpers.ToVB6VariantType(start)
@@ -243,7 +242,7 @@ Partial Public Class ADORecordset
         copy.IgnoreMoveEvents = False : copy.SavedDestination = Nothing
         copy.m_BoundControls = New List(Of IVB6BoundControl)() : copy.BindingManager = Nothing
         If m_ActiveCommand IsNot Nothing Then
-            m_DataAdapter = ADOHelpers.CreateDataAdapter(copy.m_ActiveCommand)
+            copy.m_DataAdapter = ADOHelpers.CreateDataAdapter(copy.m_ActiveCommand)
         End If
         If copy.m_ActiveConnection IsNot Nothing Then m_ActiveConnection.AddChildRecordset(copy)
         Return copy

@@ -625,6 +625,8 @@ Partial Public Class ADORecordset
                         strSelect &= param.ParameterName
 
                     Case ADOLibraryKind.Odbc
+                        ' Odbc binds "?" by position, as OleDb does.
+                        strSelect &= "?"
 
                     Case ADOLibraryKind.OracleClient
 

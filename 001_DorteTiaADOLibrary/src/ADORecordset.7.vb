@@ -98,12 +98,27 @@ Partial Public Class ADORecordset
         End Sub
 
         Public Sub DeserializeFromBinary(ByVal stream As Stream)
-            Dim ser As New BinaryFormatter
+            Dim ser As New BinaryFormatter With {.Binder = New SavedTypesBinder}
             DataTable = DirectCast(ser.Deserialize(stream), DataTable)
             SchemaTable = DirectCast(ser.Deserialize(stream), DataTable)
             Filter = DirectCast(ser.Deserialize(stream), Object)
             Sort = DirectCast(ser.Deserialize(stream), String)
         End Sub
+
+        ' A binary file is read back only as what SerializeToBinary writes: the tables (with
+        ' the version they carry) and a numeric filter. Any other type in it is refused.
+        Friend Class SavedTypesBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As System.Type
+                Select Case typeName
+                    Case "System.Data.DataTable" : Return GetType(DataTable)
+                    Case "System.Version" : Return GetType(Version)
+                    Case "System.Int32" : Return GetType(Integer)
+                End Select
+                Throw New System.Runtime.Serialization.SerializationException("Unexpected type in a saved recordset: " & typeName)
+            End Function
+        End Class
     End Class
 
     Public Function SplitMultiTableSelect(ByVal sql As String, ByVal checkCachedValue As Boolean, ByRef tableNames As String(), ByRef autoIncrFieldNames As String()) As String()
@@ -193,7 +208,7 @@ Partial Public Class ADORecordset
             If pos + 2 < tokenCount AndAlso IsAnyOf(tokens(pos + 1), "as") Then
                 pos += 2
                 tableAlias = tokens(pos)
-            ElseIf pos + 1 < tokenCount AndAlso Not IsAnyOf(tokens(pos + 1), "on", "where", "group", "union", "left", "right", "outer", "inner", "full", "cross", "join") Then
+            ElseIf pos + 1 < tokenCount AndAlso Not IsAnyOf(tokens(pos + 1), "on", "where", "group", "order by", "union", "left", "right", "outer", "inner", "full", "cross", "join") Then
                 pos += 1
                 tableAlias = tokens(pos)
             ElseIf e.Contains(".") Then
@@ -447,8 +462,8 @@ Public Class ADOStream
             Stream.WriteTo(destStream.Stream)
         ElseIf charNumber > 0 Then
             Dim buffer As Byte() = New Byte(charNumber - 1) {}
-            Stream.Read(buffer, 0, charNumber)
-            destStream.Stream.Write(buffer, 0, charNumber)
+            Dim count As Integer = Stream.Read(buffer, 0, charNumber)
+            destStream.Stream.Write(buffer, 0, count)
         End If
     End Sub
 
@@ -485,7 +500,7 @@ Public Class ADOStream
         CheckIsOpen()
         Dim start As Long = Stream.Position
         Dim b As Byte() = DirectCast(Read(-1), Byte())
-        Dim res As String = New System.Text.UTF8Encoding().GetString(b)
+        Dim res As String = CharsetEncoding.GetString(b)
         Dim used As String = res
         If numChars = -2 Then
             Dim i As Integer = res.IndexOf(LineSeparatorText)
@@ -493,7 +508,7 @@ Public Class ADOStream
         ElseIf numChars >= 0 AndAlso numChars < res.Length Then
             res = res.Substring(0, numChars) : used = res
         End If
-        Stream.Position = start + New System.Text.UTF8Encoding().GetByteCount(used)
+        Stream.Position = start + CharsetEncoding.GetByteCount(used)
         Return res
     End Function
     Public Sub SkipLine()
@@ -503,9 +518,17 @@ Public Class ADOStream
         CheckIsOpen()
         ' adWriteLine ends the text with the line separator.
         If options = ADOStreamWriteEnum.adWriteLine Then data &= LineSeparatorText
-        Dim b As Byte() = New System.Text.UTF8Encoding().GetBytes(data)
+        Dim b As Byte() = CharsetEncoding.GetBytes(data)
         Write(b)
     End Sub
+
+    ' Text is read and written in the encoding that Charset names: Unicode (UTF-16) or Ascii.
+    Private ReadOnly Property CharsetEncoding As System.Text.Encoding
+        Get
+            If IsAnyOf(m_Charset, "Ascii") Then Return System.Text.Encoding.ASCII
+            Return System.Text.Encoding.Unicode
+        End Get
+    End Property
 
     Private ReadOnly Property LineSeparatorText As String
         Get

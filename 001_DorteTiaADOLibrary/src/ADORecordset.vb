@@ -248,6 +248,8 @@ Partial Public Class ADORecordset
         End Get
         Friend Set(ByVal value As DataTable)
             m_DataTable = value
+            ' A view built over an earlier table is dropped, so DataView builds it again.
+            m_DataView = Nothing
         End Set
     End Property
 
@@ -444,10 +446,11 @@ Partial Public Class ADORecordset
             m_DataView = Nothing
         Catch ex As Exception When ex.Message.EndsWith("is a table object.")
             sp_cursoropen("SELECT * FROM " & ActiveCommand.CommandText, m_CursorHandle, cursorTypeValue, lockTypeValue, m_RecordCount)
+        Finally
+            If MaxRecords > 0 Then
+                Me.ExecuteTextCommand("SET ROWCOUNT 0", False)
+            End If
         End Try
-        If MaxRecords > 0 Then
-            Me.ExecuteTextCommand("SET ROWCOUNT 0", False)
-        End If
 
         SqlServerCursorMove(ADOEventReasonEnum.adRsnMoveFirst, 0, 0, False)
 
@@ -735,7 +738,7 @@ Partial Public Class ADORecordset
 
     Friend Function GetCurrentRowFields(ByVal fieldNames As Object) As Object()
         Dim fieldIndexes() As Integer = Me.Fields.GetFieldIndexes(fieldNames, False)
-        Dim values(fieldIndexes.Length) As Object
+        Dim values(fieldIndexes.Length - 1) As Object
         For i As Integer = 0 To fieldIndexes.Length - 1
             values(i) = GetCurrentRowField(fieldIndexes(i))
         Next i
