@@ -256,6 +256,24 @@ Public Class ScreenTests
                End Sub)
     End Sub
 
+    <Fact>
+    Public Sub PartSelectionStopsPaintingWhileTheMouseRests()
+        mtdSta(Sub()
+                   Using frm As New frmScrSelectPart(clsMtdScreen.mtdDesktopImageGet())
+                       Dim pb As Control = CType(mtdMember(frm, "pbScreen"), Control)
+                       Dim intPaints As Integer
+                       frm.Show()
+                       For Each objStep In {New With {.Name = "OnMouseDown", .At = New Point(10, 10)}, New With {.Name = "OnMouseMove", .At = New Point(60, 50)}}
+                           GetType(Control).GetMethod(objStep.Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pb, {New MouseEventArgs(MouseButtons.Left, 1, objStep.At.X, objStep.At.Y, 0)})
+                       Next
+                       mtdPump(1000)
+                       AddHandler pb.Paint, Sub() intPaints += 1
+                       mtdPump(1000)
+                       Assert.InRange(intPaints, 0, 1)
+                   End Using
+               End Sub)
+    End Sub
+
     ''' <summary>
     ''' On Mono every process has MainWindowHandle 0 (and the title "null"), so the take button
     ''' fails with Windows' invalid-handle error and the dialog closes with nothing chosen; Cancel
@@ -400,12 +418,13 @@ Public Class ScreenTests
     Public Sub CommandLineWithoutAValueOrSwitchShowsTheHelp()
         mtdSta(Sub()
                    Using tmr = mtdDrive()
-                       For Each arrArgs In {({"/part", "1", "2"}), ({"/part", "a", "1", "2", "3"}), ({"/email", "/full"}), ({"/foo"})}
+                       For Each arrArgs In {({"/part", "1", "2"}), ({"/part", "a", "1", "2", "3"}), ({"/email", "/full"}), ({"/foo"}), ({"/part", "10", "20", "30", "40", "/email"})}
                            varMessages.Clear()
                            mtdMain(arrArgs)
-                           Assert.StartsWith("=====", varMessages.First())
+                           Assert.StartsWith("=====", varMessages.Single())
                            Assert.Contains("Commandline parameters.", varMessages.First())
                        Next
+                       Assert.Empty(Directory.GetFiles(varOutbox))
                    End Using
                End Sub)
     End Sub

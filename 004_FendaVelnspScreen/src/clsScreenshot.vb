@@ -11,11 +11,15 @@ Public Class clsScreenshot
 
     Public Function mtdScreenshotTotalGet() As Bitmap
         ' Neem screenshot
+        Dim varScreenshotOld As Bitmap = varScreenshot
         varScreenshot = clsMtdScreen.mtdDesktopImageGet
+        If varScreenshotOld IsNot Nothing Then varScreenshotOld.Dispose()
         Return varScreenshot
     End Function
     Public Sub mtdScreenshotPartGet(ByVal parRectangle As Rectangle)
+        Dim varScreenshotOld As Bitmap = varScreenshot
         varScreenshot = clsMtdScreen.mtdDesktopImagePartGet(parRectangle)
+        If varScreenshotOld IsNot Nothing Then varScreenshotOld.Dispose()
     End Sub
     Public ReadOnly Property prpBitmapGet() As Bitmap
         Get
@@ -145,7 +149,7 @@ Public Class clsScreenshot
                 parFileInfo.Directory.ToString)
 
             ' Any other extension, such as .png, is still written as JPEG.
-            Select Case parFileInfo.Extension
+            Select Case LCase(parFileInfo.Extension)
                 Case Is = ".bmp"
                     parSaveFormat = Imaging.ImageFormat.Bmp
                 Case Is = ".gif"
@@ -166,6 +170,7 @@ Public Class clsScreenshot
                 MsgBox(ex.Message)
             End Try
         End If
+        parSaveFileDialog.Dispose()
     End Sub
 
     Private Sub mtdScrSaveToClipBoard()
@@ -195,6 +200,7 @@ Public Class clsScreenshot
             mtdScreenshotTotalGet)
 
         parFrmScrSelectPart.ShowDialog()
+        parFrmScrSelectPart.Dispose()
 
         ' This gives the closed selection form time to leave the screen, so it does not appear in
         ' the part capture.

@@ -145,6 +145,7 @@ Public Class frmScrMain
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
             End Try
         End If
+        frmScrAppSelect1.Dispose()
     End Sub
 
     Private Sub mnuScreenShotSelectAppToClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotSelectAppToClipboard.Click
@@ -173,6 +174,7 @@ Public Class frmScrMain
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
             End Try
         End If
+        frmScrAppSelect1.Dispose()
 
     End Sub
 
@@ -202,6 +204,7 @@ Public Class frmScrMain
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
             End Try
         End If
+        frmScrAppSelect1.Dispose()
     End Sub
 
     ''' <summary>

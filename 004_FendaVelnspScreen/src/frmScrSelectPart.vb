@@ -25,6 +25,8 @@ Public Class frmScrSelectPart
     Private varDesktopSelectedRectangle As Rectangle
 
     ' The selected portion of the screen 
+    Private varDesktopPaintedRectangle As Rectangle
+    ' The selection last drawn into pbScreen.Image 
     Private varBusyDrawing As Boolean = False
     ' Maintains state 
     Private varX1, varY1, varX2, varY2 As Integer
@@ -103,8 +105,15 @@ Public Class frmScrSelectPart
             ' Copy selected portion of screen and copy to picture box 
             e.Graphics.DrawImage(varDesktopCloned, 0, 0, Me.ClientRectangle, GraphicsUnit.Pixel)
 
-            ' Assigns a copy, because varDesktopCloned is disposed below.
-            pbScreen.Image = varDesktopCloned.Clone
+            ' Assigns a copy, because varDesktopCloned is disposed below. Setting Image raises Paint
+            ' again, so it is set only for a changed selection.
+            If varDesktopSelectedRectangle <> varDesktopPaintedRectangle Then
+                Dim varImageOld As Image = pbScreen.Image
+                pbScreen.Image = varDesktopCloned.Clone
+                ' The first image is the caller's bitmap; the later ones are copies made here.
+                If Not varDesktopPaintedRectangle.IsEmpty Then varImageOld.Dispose()
+                varDesktopPaintedRectangle = varDesktopSelectedRectangle
+            End If
         End If
 
         varDesktopCloned.Dispose()

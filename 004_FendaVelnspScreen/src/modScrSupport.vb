@@ -91,7 +91,7 @@ Module modScrSupport
 
     ''' <summary>
     ''' Switches are case-insensitive. A missing or non-numeric value, or no recognized switch, ends
-    ''' in the help message instead of an exception.
+    ''' in the help message instead of an exception, and then nothing is captured.
     ''' </summary>
     Private Sub mtdParseCommandLineParameters(ByVal parCommandLineArgs() As String)
         'vb paramChar is standaard -, /opslaan /klembord /part 1 2 3 4 /full /selectpart /email
@@ -102,13 +102,13 @@ Module modScrSupport
             For intCounter = 0 To parCommandLineArgs.GetUpperBound(0)
                 Select Case LCase(parCommandLineArgs(intCounter))
                     Case "/selectpart"
-                        varCommands += enmCommands.encCommandSelectPart
+                        varCommands = varCommands Or enmCommands.encCommandSelectPart
 
                     Case "/full"
-                        varCommands += enmCommands.encCommandFull
+                        varCommands = varCommands Or enmCommands.encCommandFull
 
                     Case "/part"
-                        varCommands += enmCommands.encCommandPart
+                        varCommands = varCommands Or enmCommands.encCommandPart
                         ' Needs four integers after /part. A missing one raises an index error; a
                         ' non-numeric one raises a cast error. The Catch below handles both.
                         varParLeft = CInt(parCommandLineArgs(intCounter + 1))
@@ -117,12 +117,12 @@ Module modScrSupport
                         varParHeight = CInt(parCommandLineArgs(intCounter + 4))
 
                     Case "/opslaan"
-                        varCommands += enmCommands.encCommandSaveToFile
+                        varCommands = varCommands Or enmCommands.encCommandSaveToFile
 
                     Case "/klembord"
-                        varCommands += enmCommands.encCommandSaveToClipboard
+                        varCommands = varCommands Or enmCommands.encCommandSaveToClipboard
                     Case "/email"
-                        varCommands += enmCommands.encSendToFendaVel
+                        varCommands = varCommands Or enmCommands.encSendToFendaVel
                         varParKlantnummer = parCommandLineArgs(intCounter + 1)
                         ' Rejects an empty value or a following switch taken as the customer
                         ' number, for example "/email /full".
@@ -140,6 +140,7 @@ Module modScrSupport
 
         Catch objException As Exception
             mtdShowHelpMessage()
+            varCommands = 0
         End Try
 
     End Sub
