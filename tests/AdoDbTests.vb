@@ -59,14 +59,22 @@ Public Class AdoDbTests
         cn.Close()
     End Sub
 
+    ''' <summary>An Access string's Mode is taken before the provider sees the string (SqlClient refuses it).</summary>
+    <Fact>
+    Public Sub AccessStringsModeReadWriteGivesModeReadWrite()
+        Dim cn As New ADOConnection()
+        Assert.Throws(Of ArgumentException)(Sub() cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=shop.mdb;Mode=ReadWrite"))
+        Assert.Equal(ADOConnectModeEnum.adModeReadWrite, cn.Mode)
+    End Sub
+
     <Fact>
     Public Sub WrongPasswordLeavesTheServersErrorInErrors()
         Dim cn As New ADOConnection()
         Dim number As Integer = ErrorNumberOf(Sub() cn.Open("Provider=SQLOLEDB;Data Source=" & StandInServer & ";User ID=sa;Password=wrong"))
-        Assert.Equal(-2147217873, number)
+        Assert.Equal(-2147217900, number)
         Assert.Equal(CInt(ADOObjectStateEnum.adStateClosed), cn.State)
         Assert.Equal(1, cn.Errors.Count)
-        Assert.Equal(-2147217873, cn.Errors(0).Number)
+        Assert.Equal(-2147217900, cn.Errors(0).Number)
         Assert.Equal(18456, cn.Errors(0).NativeError)
         Assert.Contains("Login failed", cn.Errors(0).Description)
     End Sub
@@ -121,6 +129,20 @@ Public Class AdoDbTests
         Assert.Equal("a", rs.Fields("Name").Value)
         rs.MoveNext()
         Assert.Equal("c", rs.Fields("Name").Value)
+        rs.Close()
+        cn.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AppendedParameterWithoutATypeSendsItsValue()
+        Dim table As String = NewName("cnt")
+        Dim cn As ADOConnection = OpenWithTable(table, "a", "b")
+        Dim cmd As New ADOCommand()
+        cmd.ActiveConnection = cn
+        cmd.CommandText = "SELECT Name FROM " & table & " WHERE Name = ?"
+        cmd.Parameters.Append(cmd.CreateParameter("Name", value:="b"))
+        Dim rs As ADORecordset = cmd.Execute()
+        Assert.Equal("b", rs.Fields("Name").Value)
         rs.Close()
         cn.Close()
     End Sub
@@ -335,7 +357,7 @@ Public Class AdoDbTests
         Dim cn As New ADOConnection()
         cn.Open(SaConnectionString)
         ' A statement the server refuses: ADO's number, the server's in NativeError.
-        Assert.Equal(-2147217873, ErrorNumberOf(Sub() cn.Execute("SELECT * FROM " & NewName("missing"))))
+        Assert.Equal(-2147217900, ErrorNumberOf(Sub() cn.Execute("SELECT * FROM " & NewName("missing"))))
         Assert.Equal(208, cn.Errors(0).NativeError)
         ' No transaction to end; a second one at once (SqlClient holds one).
         Assert.Equal(-2147168242, ErrorNumberOf(Sub() cn.CommitTrans()))
@@ -396,6 +418,46 @@ Public Class AdoDbTests
                       "BeginTransComplete 1", "WillExecute CREATE", "ExecuteComplete -1", "CommitTransComplete",
                       "BeginTransComplete 1", "WillExecute INSERT", "ExecuteComplete 1", "RollbackTransComplete",
                       "WillExecute PRINT", "InfoMessage hello", "ExecuteComplete -1", "Disconnect"}, log.ToArray())
+    End Sub
+
+    ''' <summary>An asynchronous open (option 16) that fails reports its error in ConnectComplete alone.</summary>
+    <Fact>
+    Public Sub FailedAsynchronousOpenRaisesConnectCompleteWithItsError()
+        Dim cn As New ADOConnection()
+        Dim done As New Threading.ManualResetEvent(False), result As ADOEventStatusEnum
+        AddHandler cn.ConnectComplete, Sub(e As ADOError, ByRef status As ADOEventStatusEnum, pc As ADOConnection)
+                                           result = If(e Is Nothing, ADOEventStatusEnum.adStatusOK, status)
+                                           done.Set()
+                                       End Sub
+        cn.Open("Provider=SQLOLEDB;Data Source=" & StandInServer & ";User ID=sa;Password=wrong", Nothing, Nothing, 16)
+        Assert.True(done.WaitOne(10000))
+        Threading.Thread.Sleep(200)
+        Assert.Equal(ADOEventStatusEnum.adStatusErrorsOccurred, result)
+        Assert.Equal(CInt(ADOObjectStateEnum.adStateClosed), cn.State)
+    End Sub
+
+    ''' <summary>An asynchronous Execute (option 16), ok or failed, leaves the command closed once complete.</summary>
+    <Fact>
+    Public Sub AsynchronousExecuteEndsInStateClosed()
+        Dim cn As New ADOConnection()
+        cn.Open(SaConnectionString)
+        Dim done As New Threading.AutoResetEvent(False), errors As New List(Of String)
+        AddHandler cn.ExecuteComplete, Sub(affected As Integer, e As ADOError, ByRef status As ADOEventStatusEnum, pcmd As ADOCommand, prs As ADORecordset, pc As ADOConnection)
+                                           errors.Add(If(e Is Nothing, "", e.Description))
+                                           done.Set()
+                                       End Sub
+        Dim cmd As New ADOCommand()
+        cmd.ActiveConnection = cn
+        For Each sql As String In {"SET NOCOUNT OFF", "SELECT * FROM " & NewName("missing")}
+            cmd.CommandText = sql
+            cmd.Execute(Nothing, Nothing, 16)
+            Assert.True(done.WaitOne(10000))
+            Threading.Thread.Sleep(200)
+            Assert.Equal(CInt(ADOObjectStateEnum.adStateClosed), cmd.State)
+        Next
+        Assert.Equal("", errors(0))
+        Assert.Contains("Invalid object name", errors(1))
+        cn.Close()
     End Sub
 
 End Class

@@ -1616,12 +1616,15 @@ Public Class ADOCommand
             ' save the error and collapse errors
             Me.ADOConnection.Errors.FillFromDBException(ent)
             Dim adoErr As ADOError = Me.ADOConnection.Errors(0)
+            ' OnExecuteComplete clears ExecuteThread, so the kind of execution is read first: an
+            ' asynchronous one reports its error through ExecuteComplete alone.
+            Dim isAsync As Boolean = Thread.CurrentThread Is ExecuteThread
             ' raise the ExecuteComplete event
             Me.ADOConnection.OnExecuteComplete(recordsAffectedFromInnerCommand, adoErr, ADOEventStatusEnum.adStatusErrorsOccurred, Me, rs, Me.ADOConnection)
             ' restore the CommandType value in case of error
             m_CommandType = previousCommandType
             ' re-throw the exception
-            Err.Raise(adoErr.Number, adoErr.Source, adoErr.Description)
+            If Not isAsync Then Err.Raise(adoErr.Number, adoErr.Source, adoErr.Description)
         End Try
 
         ' return the values to the caller

@@ -802,7 +802,7 @@ Public Class ADOConnection
             ' that's given in the connection string.
             Select Case newMode.ToLower
                Case "read" : m_Mode = ADOConnectModeEnum.adModeRead
-               Case "readwrite" : m_Mode = ADOConnectModeEnum.adModeWrite
+               Case "readwrite" : m_Mode = ADOConnectModeEnum.adModeReadWrite
                Case "share deny write" : m_Mode = ADOConnectModeEnum.adModeShareDenyWrite
                Case "share deny read|share deny write" : m_Mode = ADOConnectModeEnum.adModeShareExclusive
                Case Else : m_Mode = ADOConnectModeEnum.adModeShareDenyNone
@@ -927,8 +927,11 @@ Public Class ADOConnection
          OnConnectComplete(Nothing, adStatus, Me)
       Catch ex As Exception
          Dim adoError As New ADOError(ex)
+         ' OnConnectComplete clears OpenThread, so the kind of open is read first: an
+         ' asynchronous open reports its error through ConnectComplete alone.
+         Dim isCnAsync As Boolean = Threading.Thread.CurrentThread Is OpenThread
          OnConnectComplete(adoError, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
-         If OpenThread Is Nothing Then
+         If Not isCnAsync Then
             ProcessOpenExceptions(ex)
          End If
       End Try
@@ -1387,9 +1390,10 @@ Public Class ADOConnection
    Public Event ExecuteComplete As ADOExecuteCompleteEventHandler
 
    Protected Friend Sub OnExecuteComplete(recordsAffected As Integer, pError As ADOError, ByRef adStatus As ADOEventStatusEnum, pCommand As ADOCommand, pRecordset As ADORecordset, pConnection As ADOConnection)
-      ' ExecuteThread is cleared before the unwanted-event check, so it is reset on every
-      ' completion.
+      ' ExecuteThread, the connection's and the command's, is cleared before the unwanted-event
+      ' check, so it is reset on every completion.
       ExecuteThread = Nothing
+      If pCommand IsNot Nothing Then pCommand.ExecuteThread = Nothing
       If adStatus = ADOEventStatusEnum.adStatusUnwantedEvent Then Exit Sub
       If UseSynchronizingObject() Then
          Dim args As Object() = {recordsAffected, pError, adStatus, pCommand, pRecordset, pConnection}

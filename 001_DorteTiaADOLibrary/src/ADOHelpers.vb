@@ -79,7 +79,7 @@ Partial Friend Module ADOHelpers
         Get
             If m_reOrder Is Nothing Then
                 m_reOrder = New Regex( _
-                    "\bORDERBY\s+(\[[^\]]+\]|[^ ,]+)(\s+(ASCENDING|DESCENDING|ASC|DESC))?(\s*,\s*(\[[^\]]+\]|[^ ,]+)(\s+(ASCENDING|DESCENDING|ASC|DESC))?)*", _
+                    "\bORDER\s+BY\s+(\[[^\]]+\]|[^ ,]+)(\s+(ASCENDING|DESCENDING|ASC|DESC))?(\s*,\s*(\[[^\]]+\]|[^ ,]+)(\s+(ASCENDING|DESCENDING|ASC|DESC))?)*", _
                      RegexOptions.Compiled Or RegexOptions.Singleline Or RegexOptions.IgnoreCase)
             End If
             Return m_reOrder
@@ -513,7 +513,8 @@ Partial Friend Module ADOHelpers
                 ' long, updatable
                 value = 132
             Case ADODataTypeEnum.adVarChar, ADODataTypeEnum.adVarWChar
-                value = 0
+                ' updatable
+                value = 4
             Case ADODataTypeEnum.adVarBinary
                 ' updatable
                 value = 4
@@ -521,8 +522,7 @@ Partial Friend Module ADOHelpers
                 ADOException.WrongArgument()
         End Select
         ' The bits are ORed into currValue, so flags already set are kept and never cleared.
-        ' adVarChar and adVarWChar add nothing, and unlisted types such as adEmpty or
-        ' adChapter raise WrongArgument.
+        ' Unlisted types such as adEmpty or adChapter raise WrongArgument.
         Return currValue Or value
     End Function
 #End Region
@@ -1058,7 +1058,7 @@ Partial Friend Module ADOHelpers
     ' return a SELECT statement to return all fields in the table
     '   sql: A table or a full SELECT SQL statement
     '   filter: The default WHERE filter for the select statement
-    '   sortKey: The default ORDERBY clause
+    '   sortKey: The default ORDER BY clause
     Function BuildSelectStatement(ByVal sql As String, _
         Optional ByVal filter As String = Nothing, Optional ByVal sortKey As String = Nothing) As String
         Dim m As Match
@@ -1088,14 +1088,14 @@ Partial Friend Module ADOHelpers
         End If
         ' add a ORDER BY clause
         If Not String.IsNullOrEmpty(sortKey) Then
-            Dim orderByText As String = "ORDERBY " & sortKey
+            Dim orderByText As String = "ORDER BY " & sortKey
             ' look for an ORDER clause
             m = reOrder.Match(sql)
             If m.Success Then
                 ' replace the existing clause
                 sql = reOrder.Replace(sql, orderByText)
             Else
-                sql = sql & orderByText
+                sql = sql & " " & orderByText
             End If
         End If
 

@@ -141,7 +141,7 @@ Public Class ADOErrors
         If msg.Contains("The UPDATE statement conflicted with the FOREIGN KEY constraint") Then
             Return -2147217873
         End If
-        Return -2147217873
+        Return -2147217900
     End Function
 
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator

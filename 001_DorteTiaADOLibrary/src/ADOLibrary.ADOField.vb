@@ -296,7 +296,7 @@ Public Class ADOField
         End If
         properties.Add("BASECOLUMNNAME", ADODataTypeEnum.adVarWChar, requiredPropererty, basecolumnname)
         properties.Add("BASETABLENAME", ADODataTypeEnum.adVarWChar, requiredPropererty, basetablename)
-        properties.Add("BASECATALOGUENAME", ADODataTypeEnum.adVarWChar, requiredPropererty, basecatalogname)
+        properties.Add("BASECATALOGNAME", ADODataTypeEnum.adVarWChar, requiredPropererty, basecatalogname)
         properties.Add("KEYCOLUMN", ADODataTypeEnum.adBoolean, requiredPropererty, isKeyColumn)
         properties.Add("ISAUTOINCREMENT", ADODataTypeEnum.adBoolean, requiredPropererty, isAutoIncrement)
 

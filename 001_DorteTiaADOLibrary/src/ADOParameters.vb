@@ -189,7 +189,9 @@ Public Class ADOParameters
             Return Command.OdbcCommand.Parameters.AddWithValue(name, value)
 
         ElseIf Command.OracleCommand IsNot Nothing Then
-            Return Command.OracleCommand.Parameters.AddWithValue(name, value)
+            ' Add(name, value) does the same as AddWithValue, which Mono's OracleClient lacks:
+            ' a call to it fails this whole method there, whatever the provider.
+            Return Command.OracleCommand.Parameters.Add(name, value)
 
         Else
             Return Nothing

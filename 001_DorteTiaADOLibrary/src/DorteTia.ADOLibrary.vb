@@ -119,6 +119,8 @@ Public Class ADOCollection(Of T As Class)
         ' Does nothing when oldName is not a key. The item keeps its position in Items either
         ' way.
         If ItemDict IsNot Nothing AndAlso ItemDict.Contains(oldName) Then
+            ' A name that another item holds raises 3367 before either key changes.
+            If ItemDict.Contains(newName) AndAlso ItemDict(newName) IsNot item Then ADOException.AlreadyInCollection()
             ItemDict.Remove(oldName)
             ItemDict.Add(newName, item)
         End If
@@ -167,7 +169,7 @@ Public Class ADOCollection(Of T As Class)
 
     Default Friend Overridable ReadOnly Property Item(index As String) As T
         Get
-            If ItemDict.ContainsKey(index) Then Return CType(ItemDict(index), T)
+            If ItemDict IsNot Nothing AndAlso ItemDict.ContainsKey(index) Then Return CType(ItemDict(index), T)
 
             ADOException.WrongCollectionIndex()
             Return Nothing
