@@ -94,7 +94,7 @@ Public Class AdoTests
         Assert.Equal("ViaClone", rs.Fields("Name").Value)
     End Sub
 
-    ''' <summary>A static recordset over a table of its own moves by position.</summary>
+    ''' <summary>A static recordset over a table of its own moves by position and reads its fields.</summary>
     <Fact>
     Public Sub SetDataTableStaticRecordsetMovesByPosition()
         Dim rs As New ADORecordset()
@@ -102,6 +102,7 @@ Public Class AdoTests
         rs.SetDataTable(MakeRecordset(3).DataTable.Copy())
         rs.AbsolutePosition = 2
         Assert.Equal(2, rs.AbsolutePosition)
+        Assert.Equal(2, rs.Fields("ID").Value)
     End Sub
 
     <Fact>

@@ -231,7 +231,8 @@ Public Class ADOField
         Get
             TraceMethod()
             If Recordset.IsStandAlone() OrElse m_NumericScale >= 0 Then
-                Return m_NumericScale
+                ' A stand-alone field that was never given one, as from SetDataTable, has 0.
+                Return Math.Max(m_NumericScale, 0)
             End If
             Return GetSchemaValue("NumericScale")
         End Get
@@ -256,7 +257,8 @@ Public Class ADOField
         Get
             TraceMethod()
             If Recordset.IsStandAlone() OrElse m_Precision >= 0 Then
-                Return m_Precision
+                ' A stand-alone field that was never given one, as from SetDataTable, has 0.
+                Return Math.Max(m_Precision, 0)
             End If
             Return GetSchemaValue("NumericPrecision")
         End Get
