@@ -4,7 +4,6 @@ Imports System.Data
 Imports System.Data.Common
 Imports System.ComponentModel
 Imports DorteTia.VB6Library
-Imports DorteTia.VBLibrary
 
 ''' <summary>
 ''' Fields of a recordset, built from its data reader or data table when the recordset is open.

@@ -1,7 +1,6 @@
 Imports System.ComponentModel
 Imports System.Runtime.InteropServices
 Imports DorteTia.VB6Library
-Imports DorteTia.VBLibrary
 Imports System
 Imports System.Data
 Imports System.Data.Common

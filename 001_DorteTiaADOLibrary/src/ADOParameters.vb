@@ -3,7 +3,6 @@ Imports System.Collections.Generic
 Imports System.Data.Common
 Imports System.ComponentModel
 Imports DorteTia.VB6Library
-Imports DorteTia.VBLibrary
 
 ''' <summary>
 ''' Parameters of a single command. Count, the indexers, enumeration and Delete call

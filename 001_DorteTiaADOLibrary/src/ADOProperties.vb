@@ -2,7 +2,6 @@ Imports System
 Imports System.ComponentModel
 Imports System.Runtime.InteropServices
 Imports DorteTia.VB6Library
-Imports DorteTia.VBLibrary
 
 ''' <summary>
 ''' Properties of a parent element, held in a Visual Basic Collection keyed by property name.

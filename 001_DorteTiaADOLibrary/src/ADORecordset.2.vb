@@ -1,6 +1,5 @@
 Imports System.Threading
 Imports DorteTia.VB6Library
-Imports DorteTia.VBLibrary
 Imports DfBoolean = System.Boolean
 Imports DfVariant = System.Object
 Imports System.Data

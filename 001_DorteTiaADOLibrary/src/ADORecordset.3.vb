@@ -10,7 +10,6 @@ Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 
 Imports DorteTia.VB6Library
-Imports DorteTia.VB6Library.Internals
 Imports ADODB = DorteTia.ADOLibrary
 
 ''' <summary>

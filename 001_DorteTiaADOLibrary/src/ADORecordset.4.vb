@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Threading
-Imports DorteTia.VBLibrary
 Imports DorteTia.VB6Library
 Imports System.IO
 Imports System.Xml

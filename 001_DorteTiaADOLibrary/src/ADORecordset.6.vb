@@ -1,4 +1,3 @@
-Imports DorteTia.VBLibrary
 Imports System.ComponentModel
 Imports System.Runtime.InteropServices
 Imports DorteTia.VB6Library

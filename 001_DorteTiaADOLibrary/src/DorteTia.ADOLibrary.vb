@@ -1,5 +1,4 @@
 Imports System
-Imports DorteTia.VBLibrary
 Imports System.Collections.Generic
 
 ''' <summary>
