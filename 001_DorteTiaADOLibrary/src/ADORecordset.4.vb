@@ -12,10 +12,6 @@ Partial Public Class ADORecordset
   Inherits ADOElementBase
   Implements IVB6DataSourceSimple
 
-#Region "Private State"
-
-#End Region
-
 #Region "RefreshProperties"
 
   '''========================================================================

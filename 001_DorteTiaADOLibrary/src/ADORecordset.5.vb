@@ -7,10 +7,6 @@ Imports System.IO
 Partial Public Class ADORecordset
     Inherits ADOElementBase
 
-#Region "Fields"
-
-#End Region
-
 #Region "Public Methods"
 
     Public Sub Save(

@@ -814,8 +814,4 @@ Partial Public Class ADORecordset
 
 #End Region
 
-#Region " FetchComplete"
-
-#End Region
-
 End Class
