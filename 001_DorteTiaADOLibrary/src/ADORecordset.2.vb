@@ -1,7 +1,5 @@
 Imports System.Threading
 Imports DorteTia.VB6Library
-Imports DfBoolean = System.Boolean
-Imports DfVariant = System.Object
 Imports System.Data
 Imports System.Data.Common
 Imports System.Data.OleDb
@@ -29,7 +27,7 @@ Partial Public Class ADORecordset
     ' the data table schema
 
     ' this Object stores whether the recordset has bound controls
-    Private m_HasBoundControls As DfVariant
+    Private m_HasBoundControls As Object
 
     ' indicates whether the recordset is open
 
@@ -466,13 +464,13 @@ Partial Public Class ADORecordset
     End Sub
 
     ' returns whether the recordset is in stand-alone state (not connected to a database)
-    Friend Function IsStandAlone() As DfBoolean
+    Friend Function IsStandAlone() As Boolean
         ' Closed recordsets are treated as stand-alone too.
         Return (Me.Standalone OrElse Me.IsOpen = False)
     End Function
 
     ' returns whether the recordset is open
-    Friend Function IsOpen() As DfBoolean
+    Friend Function IsOpen() As Boolean
         ' Any of a reader, a table or a server cursor handle makes the recordset open.
         Return Me.DataReader IsNot Nothing OrElse Me.DataTable IsNot Nothing OrElse Me.CursorHandle <> 0
     End Function
@@ -557,40 +555,40 @@ Partial Public Class ADORecordset
     End Sub
 
     ' if true, the recordset is forward-only and read-only
-    Friend Function IsForwardOnlyReadOnly() As DfBoolean
+    Friend Function IsForwardOnlyReadOnly() As Boolean
         ' Reader mode is defined solely by the absence of a DataTable.
         Return Me.DataTable Is Nothing
     End Function
 
     ' if true, the recordset uses a SERVER-SIDE cursor
-    Friend Function IsServerCursor() As DfBoolean
+    Friend Function IsServerCursor() As Boolean
         Return Me.DataTable IsNot Nothing AndAlso Me.CursorHandle <> 0
     End Function
 
     ' if true the recordset uses a SERVER-SIDE FORWARD-ONLY cursor
-    Friend Function IsForwardOnlyCursor() As DfBoolean
+    Friend Function IsForwardOnlyCursor() As Boolean
         Return Me.IsServerCursor AndAlso Me.CursorType = ADOCursorTypeEnum.adOpenForwardOnly
     End Function
 
     ' if true the recordset uses a SERVER-SIDE STATIC cursor
-    Friend Function IsStaticCursor() As DfBoolean
+    Friend Function IsStaticCursor() As Boolean
         ' This test uses CursorLocation, not the cursor handle that IsServerCursor relies on.
         Return Me.CursorType = ADOCursorTypeEnum.adOpenStatic AndAlso
                 Me.CursorLocation = ADOCursorLocationEnum.adUseServer
     End Function
 
     ' if true the recordset uses a keyset cursor
-    Friend Function IsKeysetCursor() As DfBoolean
+    Friend Function IsKeysetCursor() As Boolean
         Return Me.CursorType = ADOCursorTypeEnum.adOpenKeyset
     End Function
 
     ' if true the recordset uses either a keyset or a static cursor
-    Friend Function IsKeysetOrStaticCursor() As DfBoolean
+    Friend Function IsKeysetOrStaticCursor() As Boolean
         Return Me.IsKeysetCursor OrElse Me.IsStaticCursor
     End Function
 
     ' if true the recordset uses a DYNAMIC cursor
-    Friend Function IsDynamicCursor() As DfBoolean
+    Friend Function IsDynamicCursor() As Boolean
         ' A forward-only cursor with any lock other than read-only is also treated as dynamic.
         Return Me.CursorType = ADOCursorTypeEnum.adOpenDynamic OrElse
                 (Me.CursorType = ADOCursorTypeEnum.adOpenForwardOnly AndAlso
@@ -598,12 +596,12 @@ Partial Public Class ADORecordset
     End Function
 
     ' if true the recordset uses a CLIENT-SIDE cursor
-    Friend Function IsClientCursor() As DfBoolean
+    Friend Function IsClientCursor() As Boolean
         Return Me.DataTable IsNot Nothing AndAlso Me.CursorHandle = 0
     End Function
 
     ' returns True if the Filter property has a value
-    Friend Function IsFilterActive() As DfBoolean
+    Friend Function IsFilterActive() As Boolean
         ' A numeric 0 means no filter, and any non-numeric value is an active filter.
         Return (Me.Filter IsNot Nothing AndAlso
                 (Not IsNumeric(Me.Filter) OrElse CInt(Me.Filter) <> 0))
@@ -636,7 +634,7 @@ Partial Public Class ADORecordset
     ''' Whitespace strings, numeric zero, False, Date.MinValue and Guid.Empty count as empty. Types
     ''' not listed here, such as byte arrays, never do.
     ''' </summary>
-    Private Function ValueIsEmpty(value As Object) As DfBoolean
+    Private Function ValueIsEmpty(value As Object) As Boolean
         ' determine whether value is null or empty
         If value Is Nothing OrElse TypeOf value Is DBNull Then Return True
         If TypeOf value Is String Then
@@ -707,7 +705,7 @@ Partial Public Class ADORecordset
 
     ' executes a textual command, optionally returning its result
     Friend Function ExecuteTextCommand(sql As String,
-            Optional wantResultset As DfBoolean = False) As DataTable
+            Optional wantResultset As Boolean = False) As DataTable
         Dim cn As ADOConnection = Me.ActiveCommand.ADOConnection
         Using cmd As DbCommand = cn.CreateEnrollCommand(sql, CommandType.Text)
             ' Returns Nothing when no result set is wanted.
