@@ -305,10 +305,10 @@ Public Class ADOCommand
         Parameters.Clear()
 
         ' create a named parameter for each row in the metaquery
-        Dim dir As ADOParameterDirectionEnum, pnt As ADODataTypeEnum
+        Dim dir As ADOParameterDirectionEnum, paramType As ADODataTypeEnum
         Dim maxLen As Object, prec As Object, scale As Object, typeName As String
         Dim attr As Integer
-        Dim p2 As ADOParameter
+        Dim param As ADOParameter
         For Each row As DataRow In dt.Rows
             dir = CType(row("PARAMETER_TYPE"), ADOParameterDirectionEnum)
             ' With ignoreReturnValue the return value row is skipped, so collection positions
@@ -320,24 +320,24 @@ Public Class ADOCommand
             prec = row("NUMERIC_PRECISION")
             scale = row("NUMERIC_SCALE")
             typeName = CStr(row("TYPE_NAME"))
-            pnt = CType(row("DATA_TYPE"), ADODataTypeEnum)
-            Select Case pnt
+            paramType = CType(row("DATA_TYPE"), ADODataTypeEnum)
+            Select Case paramType
                 Case ADODataTypeEnum.adBinary
                     ' binary parameters may be fixed length
-                    pnt = ADODataTypeEnum.adVarBinary
+                    paramType = ADODataTypeEnum.adVarBinary
                 Case ADODataTypeEnum.adChar
-                    pnt = ADODataTypeEnum.adVarChar
+                    paramType = ADODataTypeEnum.adVarChar
                 Case ADODataTypeEnum.adWChar
-                    pnt = ADODataTypeEnum.adVarWChar
+                    paramType = ADODataTypeEnum.adVarWChar
             End Select
-            p2 = New ADOParameter(Me)
-            p2.Name = CStr(row("PARAMETER_NAME"))
-            p2.Direction = dir
-            p2.Type = pnt
+            param = New ADOParameter(Me)
+            param.Name = CStr(row("PARAMETER_NAME"))
+            param.Direction = dir
+            param.Type = paramType
             ' DBNull catalog values become 0.
-            p2.Size = CInt(IIf(ADOHelpers.IsDBNull(maxLen), 0, maxLen))
-            p2.Precision = CByte(IIf(ADOHelpers.IsDBNull(prec), 0, prec))
-            p2.NumericScale = CByte(IIf(ADOHelpers.IsDBNull(scale), 0, scale))
+            param.Size = CInt(IIf(ADOHelpers.IsDBNull(maxLen), 0, maxLen))
+            param.Precision = CByte(IIf(ADOHelpers.IsDBNull(prec), 0, prec))
+            param.NumericScale = CByte(IIf(ADOHelpers.IsDBNull(scale), 0, scale))
 
             ' compute the Attributes property
             attr = 0
@@ -348,10 +348,10 @@ Public Class ADOCommand
             ' Long
             attr += CInt(IIf(ADOHelpers.reTextTypes.IsMatch(typeName), ADOParameterAttributesEnum.adParamLong, 0))
             ' Each flag is added at most once, so the sum equals a bitwise Or of the flags.
-            p2.Attributes = attr
+            param.Attributes = attr
 
             ' add this parameter to the collection
-            Parameters.Add(p2, p2.Name)
+            Parameters.Add(param, param.Name)
         Next
 
         ' don't re-execute this method
@@ -973,27 +973,27 @@ Public Class ADOCommand
         Else
             ' any reference to the inner parameter objects are now invalid
             Command.Parameters.Clear()
-            Dim p1 As ADOParameter
-            Dim dnp1 As DbParameter
+            Dim p As ADOParameter
+            Dim dnp As DbParameter
             ' recreate the inner parameters
-            For Each p1 In Parameters
-                Dim paramName As String = p1.Name
+            For Each p In Parameters
+                Dim paramName As String = p.Name
                 ' Output and return value parameters are always created, named or not, so
                 ' their values can be read back. Input parameters need both a type and a name
                 ' here.
-                If p1.Direction = ADOParameterDirectionEnum.adParamReturnValue OrElse
-                    p1.Direction = ADOParameterDirectionEnum.adParamOutput Then
+                If p.Direction = ADOParameterDirectionEnum.adParamReturnValue OrElse
+                    p.Direction = ADOParameterDirectionEnum.adParamOutput Then
                     ' output parameters must be added even with no name
-                    dnp1 = p1.CreateNetParameter()
-                    Command.Parameters.Add(dnp1)
-                ElseIf p1.Type <> ADODataTypeEnum.adEmpty AndAlso Not String.IsNullOrEmpty(paramName) Then
+                    dnp = p.CreateNetParameter()
+                    Command.Parameters.Add(dnp)
+                ElseIf p.Type <> ADODataTypeEnum.adEmpty AndAlso Not String.IsNullOrEmpty(paramName) Then
                     ' get type and name and recreate a new command's parameter object
-                    dnp1 = p1.CreateNetParameter()
-                    Command.Parameters.Add(dnp1)
+                    dnp = p.CreateNetParameter()
+                    Command.Parameters.Add(dnp)
                 Else
                     ' an anonymous parameter must have a well-formed name if the underlying provider is SQL Server
                     If String.IsNullOrEmpty(paramName) Then paramName = $"Param{Command.Parameters.Count + 1}"
-                    Parameters.AddWithValue(paramName, p1.Value)
+                    Parameters.AddWithValue(paramName, p.Value)
                 End If
             Next
             ' From here on only values are copied, until CommandText changes or parameters are

@@ -375,8 +375,8 @@ Public Class ADOConnection
       For ix As Integer = 0 To ChildRecordsetsWR.Count - 1
          ' A collected recordset yields Nothing, so its entry never matches. Such entries stay
          ' in the list until Close clears it.
-         Dim rs2 As ADORecordset = TryCast(ChildRecordsetsWR(ix).Target, ADORecordset)
-         If rs2 Is rs Then Return ix
+         Dim child As ADORecordset = TryCast(ChildRecordsetsWR(ix).Target, ADORecordset)
+         If child Is rs Then Return ix
       Next
       Return -1
    End Function
@@ -966,8 +966,8 @@ Public Class ADOConnection
       ' 1 with an error to BeginTransComplete, then raises.
       If IsSqlServerConnection() AndAlso Transactions.Count > 0 Then
          ' Specialcases for SQLClient: we cannot have concurrent transactions anyway. see ms kb article https://support.microsoft.com/kb/308411/en
-         Dim adoErrX As New ADOError(-2147168237, "", "")
-         OnBeginTransComplete(1, adoErrX, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
+         Dim adoError As New ADOError(-2147168237, "", "")
+         OnBeginTransComplete(1, adoError, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
          ADOException.Raise(-2147168237, Nothing, Nothing)
       End If
       ' The enum value is cast numerically, so every ADOIsolationLevelEnum value must equal the
@@ -982,8 +982,8 @@ Public Class ADOConnection
          OnBeginTransComplete(Transactions.Count, Nothing, ADOEventStatusEnum.adStatusOK, Me)
          Return Transactions.Count
       Catch ex As Exception
-         Dim adoException As ADOError = New ADOError(ex)
-         OnBeginTransComplete(Transactions.Count + 1, adoException, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
+         Dim adoError As ADOError = New ADOError(ex)
+         OnBeginTransComplete(Transactions.Count + 1, adoError, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
          Throw
       End Try
    End Function
@@ -996,8 +996,8 @@ Public Class ADOConnection
       ADOTrace.TraceMethod(Me)
       RaiseErrorIfClosed()
       If Transactions.Count = 0 Then
-         Dim adoErrX As New ADOError(-2147168242, "", "")
-         OnCommitTransComplete(adoErrX, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
+         Dim adoError As New ADOError(-2147168242, "", "")
+         OnCommitTransComplete(adoError, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
          ADOException.Raise(-2147168242, Nothing, Nothing)
       End If
       ' The transaction is popped before Commit, so a commit that throws still removes it from
@@ -1007,8 +1007,8 @@ Public Class ADOConnection
          tx.Commit()
          OnCommitTransComplete(Nothing, ADOEventStatusEnum.adStatusOK, Me)
       Catch ex As Exception
-         Dim adoException As New ADOError(ex)
-         OnCommitTransComplete(adoException, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
+         Dim adoError As New ADOError(ex)
+         OnCommitTransComplete(adoError, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
          Throw
       End Try
       ' When bit 131072 is set in Attributes, a new transaction begins right after a successful
@@ -1026,8 +1026,8 @@ Public Class ADOConnection
       ADOTrace.TraceMethod(Me)
       RaiseErrorIfClosed()
       If Transactions.Count = 0 Then
-         Dim adoErrX As New ADOError(-2147168242, "", "")
-         OnRollbackTransComplete(adoErrX, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
+         Dim adoError As New ADOError(-2147168242, "", "")
+         OnRollbackTransComplete(adoError, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
          ADOException.Raise(-2147168242, Nothing, Nothing)
       End If
       Try
@@ -1035,8 +1035,8 @@ Public Class ADOConnection
          tx.Rollback()
          OnRollbackTransComplete(Nothing, ADOEventStatusEnum.adStatusOK, Me)
       Catch ex As Exception
-         Dim adoException As New ADOError(ex)
-         OnRollbackTransComplete(adoException, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
+         Dim adoError As New ADOError(ex)
+         OnRollbackTransComplete(adoError, ADOEventStatusEnum.adStatusErrorsOccurred, Me)
          Throw
       End Try
       ' When bit 262144 is set in Attributes, a new transaction begins right after a successful
@@ -1154,12 +1154,12 @@ Public Class ADOConnection
 
 
    Private Sub ExecuteCore(args As Object)
-      Dim args2 As Object() = CType(args, Object())
-      Dim cmd As ADOCommand = CType(args2(0), ADOCommand)
-      Dim recordsAffected As Object = args2(1)
-      Dim options As Integer = CInt(args2(2))
-      Dim rs As ADORecordset = TryCast(args2(3), ADORecordset)
-      Dim adStatus As ADOEventStatusEnum = CType(args2(4), ADOEventStatusEnum)
+      Dim arguments As Object() = CType(args, Object())
+      Dim cmd As ADOCommand = CType(arguments(0), ADOCommand)
+      Dim recordsAffected As Object = arguments(1)
+      Dim options As Integer = CInt(arguments(2))
+      Dim rs As ADORecordset = TryCast(arguments(3), ADORecordset)
+      Dim adStatus As ADOEventStatusEnum = CType(arguments(4), ADOEventStatusEnum)
       Dim ra As Integer = -1
       Try
          rs = cmd.Execute(recordsAffected, Nothing, options)
@@ -1172,8 +1172,8 @@ Public Class ADOConnection
          OnExecuteComplete(ra, adoError, ADOEventStatusEnum.adStatusErrorsOccurred, cmd, rs, Me)
          If ExecuteThread Is Nothing Then ProcessExecuteExceptions(ex)
       End Try
-      args2(1) = ra
-      args2(3) = rs
+      arguments(1) = ra
+      arguments(3) = rs
    End Sub
 
    Private Sub ProcessExecuteExceptions(ex As Exception)
@@ -1438,8 +1438,8 @@ Public Class ADOConnection
       If IgnoreInfoMessageEvents Then Exit Sub
       ' Errors is replaced for each message batch rather than accumulated.
       Errors.Clear()
-      For Each e2 As OleDb.OleDbError In e.Errors
-         Errors.Add(e2.NativeError, e2.Message, e2.Source)
+      For Each dbError As OleDb.OleDbError In e.Errors
+         Errors.Add(dbError.NativeError, dbError.Message, dbError.Source)
       Next
       OnInfoMessage()
    End Sub
@@ -1447,8 +1447,8 @@ Public Class ADOConnection
    Private Sub SQLConnection_InfoMessage(sender As System.Object, e As System.Data.SqlClient.SqlInfoMessageEventArgs)
       If IgnoreInfoMessageEvents Then Exit Sub
       Errors.Clear()
-      For Each e2 As SqlClient.SqlError In e.Errors
-         Errors.Add(e2.Number, e2.Message, e2.Source)
+      For Each dbError As SqlClient.SqlError In e.Errors
+         Errors.Add(dbError.Number, dbError.Message, dbError.Source)
       Next
       OnInfoMessage()
    End Sub
@@ -1456,8 +1456,8 @@ Public Class ADOConnection
    Private Sub ODBCConnection_InfoMessage(sender As System.Object, e As System.Data.Odbc.OdbcInfoMessageEventArgs)
       If IgnoreInfoMessageEvents Then Exit Sub
       Errors.Clear()
-      For Each e2 As Odbc.OdbcError In e.Errors
-         Errors.Add(e2.NativeError, e2.Message, e2.Source)
+      For Each dbError As Odbc.OdbcError In e.Errors
+         Errors.Add(dbError.NativeError, dbError.Message, dbError.Source)
       Next
       OnInfoMessage()
    End Sub

@@ -278,8 +278,8 @@ Public Class ADOField
         ' and IsKey are optional columns that default to empty or False. IsAutoIncrement and
         ' BaseSchemaName are read without a column check, so the schema table must contain them.
         ' The catalog name comes from the recordset, not the schema.
-        Dim requiredPropererty As ADOPropertyAttributesEnum = ADOPropertyAttributesEnum.adPropRequired
-        Dim notSupportedPropererty As ADOPropertyAttributesEnum = ADOPropertyAttributesEnum.adPropNotSupported
+        Dim requiredProperty As ADOPropertyAttributesEnum = ADOPropertyAttributesEnum.adPropRequired
+        Dim notSupportedProperty As ADOPropertyAttributesEnum = ADOPropertyAttributesEnum.adPropNotSupported
         Dim fieldSchema As DB.DataRow = Recordset.GetSchemaRow(Index)
 
         Dim basecatalogname As String = Recordset.BaseCatalogName
@@ -296,11 +296,11 @@ Public Class ADOField
         If fieldSchema.Table.Columns.Contains("IsKey") AndAlso Not ADOHelpers.IsDBNull(fieldSchema("IsKey")) Then
             isKeyColumn = CBool(fieldSchema("IsKey"))
         End If
-        properties.Add("BASECOLUMNNAME", ADODataTypeEnum.adVarWChar, requiredPropererty, basecolumnname)
-        properties.Add("BASETABLENAME", ADODataTypeEnum.adVarWChar, requiredPropererty, basetablename)
-        properties.Add("BASECATALOGNAME", ADODataTypeEnum.adVarWChar, requiredPropererty, basecatalogname)
-        properties.Add("KEYCOLUMN", ADODataTypeEnum.adBoolean, requiredPropererty, isKeyColumn)
-        properties.Add("ISAUTOINCREMENT", ADODataTypeEnum.adBoolean, requiredPropererty, isAutoIncrement)
+        properties.Add("BASECOLUMNNAME", ADODataTypeEnum.adVarWChar, requiredProperty, basecolumnname)
+        properties.Add("BASETABLENAME", ADODataTypeEnum.adVarWChar, requiredProperty, basetablename)
+        properties.Add("BASECATALOGNAME", ADODataTypeEnum.adVarWChar, requiredProperty, basecatalogname)
+        properties.Add("KEYCOLUMN", ADODataTypeEnum.adBoolean, requiredProperty, isKeyColumn)
+        properties.Add("ISAUTOINCREMENT", ADODataTypeEnum.adBoolean, requiredProperty, isAutoIncrement)
 
         ' These four are registered as not supported, with fixed empty or False values.
         Dim relationCondition As String = ""
@@ -311,10 +311,10 @@ Public Class ADOField
         If Not ADOHelpers.IsDBNull(fieldSchema("BaseSchemaName")) Then
             baseschemaName = CStr(fieldSchema("BaseSchemaName"))
         End If
-        properties.Add("BASESCHEMANAME", ADODataTypeEnum.adVarWChar, notSupportedPropererty, baseschemaName)
-        properties.Add("RELATIONCONDITIONS", ADODataTypeEnum.adVarBinary, notSupportedPropererty, relationCondition)
-        properties.Add("CALCULATIONINFO", ADODataTypeEnum.adVarBinary, notSupportedPropererty, calculationInfo)
-        properties.Add("OPTIMIZE", ADODataTypeEnum.adBoolean, notSupportedPropererty, optimize)
+        properties.Add("BASESCHEMANAME", ADODataTypeEnum.adVarWChar, notSupportedProperty, baseschemaName)
+        properties.Add("RELATIONCONDITIONS", ADODataTypeEnum.adVarBinary, notSupportedProperty, relationCondition)
+        properties.Add("CALCULATIONINFO", ADODataTypeEnum.adVarBinary, notSupportedProperty, calculationInfo)
+        properties.Add("OPTIMIZE", ADODataTypeEnum.adBoolean, notSupportedProperty, optimize)
     End Sub
 
     ''' <summary>

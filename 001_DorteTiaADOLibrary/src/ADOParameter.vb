@@ -65,34 +65,34 @@ Public Class ADOParameter
         Size = par.Size
 
         If TypeOf par Is OleDbParameter Then
-            Dim par2 As OleDbParameter = CType(par, OleDbParameter)
-            NumericScale = par2.Scale
-            Precision = par2.Precision
-            Type = ADOHelpers.FromProviderDataType(par2.DbType, ADOLibraryKind.OleDb, par2.Size, Me.Command.ADOConnection)
+            Dim oleDbPar As OleDbParameter = CType(par, OleDbParameter)
+            NumericScale = oleDbPar.Scale
+            Precision = oleDbPar.Precision
+            Type = ADOHelpers.FromProviderDataType(oleDbPar.DbType, ADOLibraryKind.OleDb, oleDbPar.Size, Me.Command.ADOConnection)
             ' Attributes is assigned, not OR-ed. Nullable is the only flag this constructor
             ' can set.
-            If par2.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
+            If oleDbPar.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
 
         ElseIf TypeOf par Is OdbcParameter Then
-            Dim par2 As OdbcParameter = CType(par, OdbcParameter)
-            NumericScale = par2.Scale
-            Precision = par2.Precision
-            If par2.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
-            Type = ADOHelpers.FromProviderDataType(par2.DbType, ADOLibraryKind.Odbc, par2.Size, Me.Command.ADOConnection)
+            Dim odbcPar As OdbcParameter = CType(par, OdbcParameter)
+            NumericScale = odbcPar.Scale
+            Precision = odbcPar.Precision
+            If odbcPar.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
+            Type = ADOHelpers.FromProviderDataType(odbcPar.DbType, ADOLibraryKind.Odbc, odbcPar.Size, Me.Command.ADOConnection)
 
         ElseIf TypeOf par Is SqlParameter Then
-            Dim par2 As SqlParameter = CType(par, SqlParameter)
-            NumericScale = par2.Scale
-            Precision = par2.Precision
-            Type = ADOHelpers.FromProviderDataType(par2.SqlDbType, ADOLibraryKind.SqlClient, par2.Size, Me.Command.ADOConnection)
-            If par2.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
+            Dim sqlPar As SqlParameter = CType(par, SqlParameter)
+            NumericScale = sqlPar.Scale
+            Precision = sqlPar.Precision
+            Type = ADOHelpers.FromProviderDataType(sqlPar.SqlDbType, ADOLibraryKind.SqlClient, sqlPar.Size, Me.Command.ADOConnection)
+            If sqlPar.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
 
         ElseIf TypeOf par Is OracleParameter Then
             ' The Oracle branch copies no Scale or Precision, so NumericScale and Precision
             ' stay zero.
-            Dim par2 As OracleParameter = CType(par, OracleParameter)
-            Type = ADOHelpers.FromProviderDataType(par2.OracleType, ADOLibraryKind.OracleClient, par2.Size, Me.Command.ADOConnection)
-            If par2.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
+            Dim oraclePar As OracleParameter = CType(par, OracleParameter)
+            Type = ADOHelpers.FromProviderDataType(oraclePar.OracleType, ADOLibraryKind.OracleClient, oraclePar.Size, Me.Command.ADOConnection)
+            If oraclePar.IsNullable Then Attributes = ADOParameterAttributesEnum.adParamNullable
 
         End If
     End Sub

@@ -138,14 +138,14 @@ Partial Public Class ADORecordset
             If TypeOf data Is String Then
                 value = value.ToString & data.ToString
             ElseIf TypeOf data Is Byte() Then
-                Dim val2() As Byte = DirectCast(data, Byte())
-                Dim val1() As Byte = DirectCast(value, Byte())
-                Dim oldLen As Integer = val1.Length
+                Dim dataAsArray() As Byte = DirectCast(data, Byte())
+                Dim valueAsArray() As Byte = DirectCast(value, Byte())
+                Dim oldLen As Integer = valueAsArray.Length
                 ' For example, appending 2 bytes to 3 resizes to 5 and copies the new bytes at
                 ' offset 3.
-                ReDim Preserve val1(oldLen + val2.Length - 1)
-                Array.Copy(val2, 0, val1, oldLen, val2.Length)
-                value = val1
+                ReDim Preserve valueAsArray(oldLen + dataAsArray.Length - 1)
+                Array.Copy(dataAsArray, 0, valueAsArray, oldLen, dataAsArray.Length)
+                value = valueAsArray
             Else
                 ADOException.WrongArgument()
             End If

@@ -579,15 +579,15 @@ Partial Public Class ADORecordset
         If activeCnn IsNot Nothing Then activeCnn.IsOpen()
 
         ' optionally create a new table that will hold the data from the database
-        Dim sDT As DataTable
+        Dim syncTable As DataTable
         ' Underlying values go into a copy, so current values and pending edits in DataTable
         ' are kept.
         If resyncValues = ADOResyncEnum.adResyncUnderlyingValues Then
             ResyncTable = DataTable.Copy()
-            sDT = ResyncTable
+            syncTable = ResyncTable
         Else
             ResyncTable = Nothing
-            sDT = DataTable
+            syncTable = DataTable
         End If
 
         ' create a temporary ADOCommand and DbCommand to execute the query
@@ -636,7 +636,7 @@ Partial Public Class ADORecordset
                 cmd.Parameters.Add(param)
 
                 ' add column in the PrimaryKey array
-                recordKeyColumns.Add(sDT.Columns(f.Name))
+                recordKeyColumns.Add(syncTable.Columns(f.Name))
             Next
 
         Else
@@ -680,7 +680,7 @@ Partial Public Class ADORecordset
             cmd.Parameters.Add(param)
 
             ' add column in the PrimaryKey array
-            recordKeyColumns.Add(sDT.Columns(keyField.Name))
+            recordKeyColumns.Add(syncTable.Columns(keyField.Name))
         End If
 
         ' prepare the DbCommand and create a related DataAdapter
@@ -694,22 +694,22 @@ Partial Public Class ADORecordset
         Dim primaryKey() As DataColumn = DataTable.PrimaryKey
 
         ' set the primary key for the destination table 
-        sDT.PrimaryKey = recordKeyColumns.ToArray()
+        syncTable.PrimaryKey = recordKeyColumns.ToArray()
 
         ' loop on each row and update it or create a new one
         Select Case affectRecords
             Case ADOAffectEnum.adAffectCurrent
                 ' A server cursor holds its current record in its buffer row.
-                ResyncRow(cmd, da, If(IsServerCursor(), CurrentCursorRow, CurrentDataViewRow.Row), sDT)
+                ResyncRow(cmd, da, If(IsServerCursor(), CurrentCursorRow, CurrentDataViewRow.Row), syncTable)
 
             Case ADOAffectEnum.adAffectGroup
                 For i As Integer = 0 To DataView.Count - 1
-                    ResyncRow(cmd, da, DataView.Item(i).Row, sDT)
+                    ResyncRow(cmd, da, DataView.Item(i).Row, syncTable)
                 Next
 
             Case ADOAffectEnum.adAffectAll, ADOAffectEnum.adAffectAllChapters
                 For Each row As DataRow In DataTable.Rows
-                    ResyncRow(cmd, da, row, sDT)
+                    ResyncRow(cmd, da, row, syncTable)
                 Next
 
         End Select

@@ -757,11 +757,11 @@ Partial Public Class ADORecordset
         Dim status As ADOEventStatusEnum = ADOEventStatusEnum.adStatusOK
 
         Dim fieldIndex As Integer
-        Dim fields2(fieldIndexes.Length - 1) As Object
+        Dim changedFields(fieldIndexes.Length - 1) As Object
         For fieldIndex = 0 To fieldCount - 1
-            fields2(fieldIndex) = Me.Fields(fieldIndexes(fieldIndex))
+            changedFields(fieldIndex) = Me.Fields(fieldIndexes(fieldIndex))
         Next fieldIndex
-        OnWillChangeField(fieldCount, fields2, status, Me)
+        OnWillChangeField(fieldCount, changedFields, status, Me)
 
         Me.EditInProgress = True
 
@@ -796,7 +796,7 @@ Partial Public Class ADORecordset
         Next fieldIndex
 
         'only one OnFieldChangeComplete is raised 
-        OnFieldChangeComplete(fieldCount, fields2, Nothing, status, Me)
+        OnFieldChangeComplete(fieldCount, changedFields, Nothing, status, Me)
 
         If changeRecord Then
             OnRecordChangeComplete(eventReason, 1, Nothing, status, Me)
