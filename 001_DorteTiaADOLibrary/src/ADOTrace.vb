@@ -40,18 +40,18 @@ Public Class ADOTrace
 		If Not Enabled Then Exit Sub
 
 		Dim buf As New System.Text.StringBuilder()
-		Dim calledMethod As MethodBase, callerMethod As MethodBase
+		Dim callingMethod As MethodBase, tracedMethod As MethodBase
 		' Skipping this routine's own frame leaves frame 0 as the public Trace wrapper, frame
 		' 1 as the traced member and frame 2 as the code that called that member.
 		Dim stackTrace As New System.Diagnostics.StackTrace(1 + FrameOffset)
-		Dim callerFrame As System.Diagnostics.StackFrame = stackTrace.GetFrame(1)
-		callerMethod = callerFrame.GetMethod()
-		Dim calledFrame As System.Diagnostics.StackFrame = stackTrace.GetFrame(2)
-		calledMethod = calledFrame.GetMethod()
+		Dim tracedFrame As System.Diagnostics.StackFrame = stackTrace.GetFrame(1)
+		tracedMethod = tracedFrame.GetMethod()
+		Dim callingFrame As System.Diagnostics.StackFrame = stackTrace.GetFrame(2)
+		callingMethod = callingFrame.GetMethod()
 
 		' A traced member called from inside this library is an inner call, so it is written
 		' as a comment line or dropped altogether.
-		If calledMethod.DeclaringType.FullName.Contains("ADOLibrary.") Then
+		If callingMethod.DeclaringType.FullName.Contains("ADOLibrary.") Then
 			If Not IncludeInnerCalls Then Exit Sub
 			buf.Insert(0, "  ' ")
 		End If
@@ -65,13 +65,13 @@ Public Class ADOTrace
 
 		' get the name of the object, the method name, and the arguments
 		objName = GetObjectName(obj)
-		memberName = callerMethod.Name
+		memberName = tracedMethod.Name
 		argValues = GetArgumentValues(memberName, args)
 
 		hasReturnValue = False
 
 		' emit the call
-		If TypeOf callerMethod Is ConstructorInfo Then
+		If TypeOf tracedMethod Is ConstructorInfo Then
 			' Constructors are written as a declaration, e.g. "Dim cn3 As New
 			' ADOConnection()".
 			buf.AppendFormat("Dim {0} As New {1}{2}", objName, obj.GetType.Name, argValues)
@@ -88,7 +88,7 @@ Public Class ADOTrace
 		Else
 			buf.AppendFormat("{0}.{1}{2}", objName, memberName, argValues)
 			' Methods leave the line open only when they return a value.
-			hasReturnValue = (DirectCast(callerMethod, MethodInfo).ReturnType.FullName <> "System.Void")
+			hasReturnValue = (DirectCast(tracedMethod, MethodInfo).ReturnType.FullName <> "System.Void")
 		End If
 
 		' Missing.Value marks "no return value"; Nothing is a real value and is written as
@@ -105,7 +105,7 @@ Public Class ADOTrace
 		' The open call is remembered so the next traced call first ends its line.
 		If hasReturnValue Then
 			PendingObject = obj
-			PendingMethod = callerMethod
+			PendingMethod = tracedMethod
 		Else
 			PendingObject = Nothing
 			PendingMethod = Nothing
