@@ -802,7 +802,7 @@ Partial Public Class ADORecordset
     Public Property [Sort]() As String
         Get
             ADOTrace.TraceMethodReturn(Me, m_Sort)
-            Return CStr(m_Sort)
+            Return m_Sort
 
         End Get
         Set(ByVal value As String)
@@ -819,7 +819,7 @@ Partial Public Class ADORecordset
     Public Property PageSize() As Integer
         Get
             ADOTrace.TraceMethodReturn(Me, m_PageSize)
-            Return CInt(m_PageSize)
+            Return m_PageSize
 
         End Get
         Set(ByVal value As Integer)
@@ -833,7 +833,7 @@ Partial Public Class ADORecordset
 
     Public Property CacheSize() As Integer
         Get
-            Return CInt(m_CacheSize)
+            Return m_CacheSize
         End Get
         Set(ByVal Value As Integer)
             m_CacheSize = Value
