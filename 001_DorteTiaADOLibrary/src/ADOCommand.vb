@@ -1612,9 +1612,8 @@ Public Class ADOCommand
             ' Only a DbException becomes ADO errors and an ExecuteComplete event, and the
             ' first collected error is the one raised. m_CommandType is set directly, skipping
             ' the setter's validation and trace.
-            Dim ent As DbException = e
             ' save the error and collapse errors
-            Me.ADOConnection.Errors.FillFromDBException(ent)
+            Me.ADOConnection.Errors.FillFromDBException(e)
             Dim adoErr As ADOError = Me.ADOConnection.Errors(0)
             ' OnExecuteComplete clears ExecuteThread, so the kind of execution is read first: an
             ' asynchronous one reports its error through ExecuteComplete alone.

@@ -655,7 +655,6 @@ Partial Public Class ADORecordset
         m = ADOHelpers.reToken.Matches(expression)
         Dim parenthesisDepth As Integer = 0
         Dim orCount As Integer = 0
-        Dim result As String
 
         Dim tokens(m.Count - 1) As String
         For i As Integer = 0 To m.Count - 1
@@ -753,8 +752,7 @@ Partial Public Class ADORecordset
         Next i
 
         ' Combine tokens at last
-        result = String.Join(" ", tokens)
-        Return result
+        Return String.Join(" ", tokens)
     End Function
 
     ''' <summary>

@@ -586,13 +586,11 @@ Friend Class ADOException
     ''' Builds the error object without raising it, with source and description left empty.
     ''' </summary>
     Public Shared Function CreateCanceledError() As ADOError
-        Dim err As New ADOError(3712, "", "")
-        Return err
+        Return New ADOError(3712, "", "")
     End Function
 
     Public Shared Function CreateOperationWasCanceledError() As ADOError
-        Dim err As New ADOError(-2147217842, "", "")
-        Return err
+        Return New ADOError(-2147217842, "", "")
     End Function
 
 
