@@ -1331,7 +1331,7 @@ Public Class ADOCommand
         Get
             ADOTrace.TraceMethodReturn(Me, 0)
             ' 4 = executing, 0 = closed
-            If ExecuteThread Is Nothing Then Return 0 Else Return 4
+            If ExecuteThread Is Nothing Then Return ADOObjectStateEnum.adStateClosed Else Return ADOObjectStateEnum.adStateExecuting
         End Get
     End Property
 
@@ -1422,7 +1422,7 @@ Public Class ADOCommand
         ADOTrace.TraceMethod(Me, recordsAffected, parameters, options)
 
         ' modify the Options if necessary
-        If options = -1 Then options = 0
+        If options = ADOExecuteOptionEnum.adOptionUnspecified Then options = 0
 
         ' save the current CommandType, it can be temporarily changed
         Dim previousCommandType As ADOCommandTypeEnum = CommandType
@@ -1437,10 +1437,10 @@ Public Class ADOCommand
         ' determine the type of the SQL statement, if possible
         Dim stmtKind As SqlStatementKind
         ' The no-records flag wins over the stream flag when both are set.
-        If (options And 128) <> 0 Then
+        If (options And ADOExecuteOptionEnum.adExecuteNoRecords) <> 0 Then
             ' if the "no records" flag is on, this is definitely an action with no Recordset return
             stmtKind = SqlStatementKind.Action
-        ElseIf (options And 1024) <> 0 Then
+        ElseIf (options And ADOExecuteOptionEnum.adExecuteStream) <> 0 Then
             ' if the stream flag is on, this is definitely a statement that returns a stream
             stmtKind = SqlStatementKind.StreamReturning
         Else
@@ -1517,7 +1517,7 @@ Public Class ADOCommand
         ' return values
         recordsAffected = recordsAffectedFromInnerCommand
         ' create a dummy object if records may be returned
-        If rs Is Nothing AndAlso (options And 128) = 0 Then rs = New ADORecordset()
+        If rs Is Nothing AndAlso (options And ADOExecuteOptionEnum.adExecuteNoRecords) = 0 Then rs = New ADORecordset()
 
         ' return the ADORecordset object
         Return rs

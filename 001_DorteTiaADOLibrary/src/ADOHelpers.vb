@@ -508,16 +508,16 @@ Partial Friend Module ADOHelpers
                 ADODataTypeEnum.adDate, ADODataTypeEnum.adDBDate, ADODataTypeEnum.adDBTime, ADODataTypeEnum.adDBTimeStamp, ADODataTypeEnum.adFileTime, _
                 ADODataTypeEnum.adGUID, ADODataTypeEnum.adBinary, ADODataTypeEnum.adIUnknown, ADODataTypeEnum.adIDispatch
                 ' fixed-length, updatable
-                value = 20
+                value = ADOFieldAttributeEnum.adFldFixed Or ADOFieldAttributeEnum.adFldUpdatable
             Case ADODataTypeEnum.adBSTR, ADODataTypeEnum.adLongVarChar, ADODataTypeEnum.adLongVarWChar, ADODataTypeEnum.adLongVarBinary
                 ' long, updatable
-                value = 132
+                value = ADOFieldAttributeEnum.adFldLong Or ADOFieldAttributeEnum.adFldUpdatable
             Case ADODataTypeEnum.adVarChar, ADODataTypeEnum.adVarWChar
                 ' updatable
-                value = 4
+                value = ADOFieldAttributeEnum.adFldUpdatable
             Case ADODataTypeEnum.adVarBinary
                 ' updatable
-                value = 4
+                value = ADOFieldAttributeEnum.adFldUpdatable
             Case Else
                 ADOException.WrongArgument()
         End Select
@@ -1142,7 +1142,7 @@ Partial Friend Module ADOHelpers
     ' return True if an option argument is a valid asyncExecute/asyncFetchXxx
     Function IsAsyncCommand(ByVal options As Integer) As Boolean
         ' adAsyncExecute, adAsyncFetch, adAsyncFetchNonBlocking
-        Return (options And 112) <> 0
+        Return (options And (ADOExecuteOptionEnum.adAsyncExecute Or ADOExecuteOptionEnum.adAsyncFetch Or ADOExecuteOptionEnum.adAsyncFetchNonBlocking)) <> 0
     End Function
 
     ' find the placeholders within an SQL string, can also capture automatic field info

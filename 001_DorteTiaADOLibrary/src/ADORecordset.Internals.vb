@@ -663,11 +663,11 @@ Partial Public Class ADORecordset
         value = ADOHelpers.GetRealValue(value)
         If acceptEnums Then
             ' handle enums
-            If value Is Nothing OrElse CInt(value) = 0 Then
+            If value Is Nothing OrElse CInt(value) = ADOBookmarkEnum.adBookmarkCurrent Then
                 Return Me.RowIndex()
-            ElseIf CInt(value) = 1 Then
+            ElseIf CInt(value) = ADOBookmarkEnum.adBookmarkFirst Then
                 Return 0
-            ElseIf CInt(value) = 2 Then
+            ElseIf CInt(value) = ADOBookmarkEnum.adBookmarkLast Then
                 Return Me.RecordCount - 1
             End If
         End If

@@ -210,7 +210,7 @@ Partial Public Class ADORecordset
         ADOTrace.TraceMethod(Me, lockType)
         CheckIsBookmarkable()
         ' -1 keeps this recordset's lock type. Any other value must be a valid lock type.
-        If lockType = -1 Then lockType = Me.LockType Else ADOHelpers.CheckEnumValue(CType(lockType, ADOLockTypeEnum))
+        If lockType = ADOLockTypeEnum.adLockUnspecified Then lockType = Me.LockType Else ADOHelpers.CheckEnumValue(CType(lockType, ADOLockTypeEnum))
         Dim copy As ADORecordset = CType(MemberwiseClone(), ADORecordset)
         ' The clone shares the DataTable but gets its own view, so its position, filter and sort
         ' are independent.
@@ -332,22 +332,22 @@ Partial Public Class ADORecordset
         ElseIf IsKeysetCursor() Then
             options = 942848
             If LockType <> ADOLockTypeEnum.adLockReadOnly Then
-                options = options Or 16778240 Or 16779264 Or 16809984 Or 65536
+                options = options Or ADOCursorOptionEnum.adAddNew Or ADOCursorOptionEnum.adDelete Or ADOCursorOptionEnum.adUpdate Or ADOCursorOptionEnum.adUpdateBatch
             End If
             ' Clears the single bit with value 131072 from the keyset set, even after the
             ' non-read-only bits are added.
-            options = options And -131073
+            options = options And Not ADOCursorOptionEnum.adResync
         ElseIf CursorType = ADOCursorTypeEnum.adOpenDynamic AndAlso CursorLocation = ADOCursorLocationEnum.adUseServer Then
             options = 786944
             If LockType <> ADOLockTypeEnum.adLockReadOnly Then
-                options = options Or 16778240 Or 16779264 Or 16809984 Or 65536
+                options = options Or ADOCursorOptionEnum.adAddNew Or ADOCursorOptionEnum.adDelete Or ADOCursorOptionEnum.adUpdate Or ADOCursorOptionEnum.adUpdateBatch
             End If
         ElseIf CursorType = ADOCursorTypeEnum.adOpenStatic AndAlso CursorLocation = ADOCursorLocationEnum.adUseServer Then
             options = 811776
         ElseIf CursorType = ADOCursorTypeEnum.adOpenStatic AndAlso CursorLocation = ADOCursorLocationEnum.adUseClient Then
             options = 942848
             If LockType <> ADOLockTypeEnum.adLockReadOnly Then
-                options = options Or 16778240 Or 16779264 Or 16809984 Or 65536
+                options = options Or ADOCursorOptionEnum.adAddNew Or ADOCursorOptionEnum.adDelete Or ADOCursorOptionEnum.adUpdate Or ADOCursorOptionEnum.adUpdateBatch
             End If
         End If
         ' True only when every requested bit is in the set for this cursor. Combinations not

@@ -66,8 +66,8 @@ Partial Public Class ADORecordset
   ''' Kind of source argument
   ''' </param>
   Public Sub Open(Optional ByVal source As Object = Nothing, Optional ByVal activeConnection As Object = Nothing,
-                  Optional ByVal cursorType As ADOCursorTypeEnum = CType(-1, ADOCursorTypeEnum),
-                  Optional ByVal lockType As ADOLockTypeEnum = CType(-1, ADOLockTypeEnum),
+                  Optional ByVal cursorType As ADOCursorTypeEnum = ADOCursorTypeEnum.adOpenUnspecified,
+                  Optional ByVal lockType As ADOLockTypeEnum = ADOLockTypeEnum.adLockUnspecified,
                   Optional ByVal options As Integer = -1)
 
     ' Deal with older versions
@@ -105,7 +105,7 @@ Partial Public Class ADORecordset
     Dim savedActiveConnection = activeConnection
     If source Is Nothing Then source = Me.Source
     If activeConnection Is Nothing Then activeConnection = Me.ActiveConnection
-    If cursorType = -1 Then cursorType = Me.CursorType
+    If cursorType = ADOCursorTypeEnum.adOpenUnspecified Then cursorType = Me.CursorType
     If m_Fields IsNot Nothing AndAlso Me.Fields.Count > 0 AndAlso source Is Nothing AndAlso activeConnection Is Nothing Then
       ' Detect a standalone recordset (Fields are present but no connection or source)
       Open_Standalone()
@@ -126,7 +126,7 @@ Partial Public Class ADORecordset
                     Or ADOCommandTypeEnum.adCmdFile Or ADOCommandTypeEnum.adCmdTableDirect
     Dim optionsType As ADOCommandTypeEnum = ADOCommandTypeEnum.adCmdUnknown
     ' Note: Don't check for valid(!) options here, this is done in Command.Execute
-    If options <> -1 AndAlso (options And commandTypeMask) <> 0 Then
+    If options <> ADOExecuteOptionEnum.adOptionUnspecified AndAlso (options And commandTypeMask) <> 0 Then
       optionsType = CType(options And commandTypeMask, ADOCommandTypeEnum)
     End If
 
@@ -183,9 +183,9 @@ Partial Public Class ADORecordset
       End If
     End If
 
-    If lockType = -1 Then lockType = Me.LockType
-    If options = -1 Then options = 0
-    If options <> -1 AndAlso (options And commandTypeMask) <> 0 Then
+    If lockType = ADOLockTypeEnum.adLockUnspecified Then lockType = Me.LockType
+    If options = ADOExecuteOptionEnum.adOptionUnspecified Then options = 0
+    If options <> ADOExecuteOptionEnum.adOptionUnspecified AndAlso (options And commandTypeMask) <> 0 Then
       optionsType = CType(options And commandTypeMask, ADOCommandTypeEnum)
     End If
 
@@ -777,7 +777,7 @@ Partial Public Class ADORecordset
       ADOTrace.TraceMethod(Me)
       CheckIsOpen()
 
-      If IsForwardOnlyReadOnly() Then Return 0
+      If IsForwardOnlyReadOnly() Then Return ADORecordStatusEnum.adRecOK
 
       Dim recordStatus As ADORecordStatusEnum
       Dim row As DataRow = CurrentDataViewRow.Row
@@ -786,7 +786,7 @@ Partial Public Class ADORecordset
       ' Server cursors only know about deleted rows
       If IsServerCursor() Then
         If row.RowState = DataRowState.Deleted Then Return ADORecordStatusEnum.adRecDBDeleted
-        Return 0
+        Return ADORecordStatusEnum.adRecOK
       End If
 
       Select Case row.RowState

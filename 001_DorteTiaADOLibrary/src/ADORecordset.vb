@@ -539,7 +539,7 @@ Partial Public Class ADORecordset
         SetRowIndex(0, ADOEventReasonEnum.adRsnMove)
         Me.Standalone = True
         Me.IsCustomDisconnectedRecordset = True
-        If lockType <> -1 Then
+        If lockType <> ADOLockTypeEnum.adLockUnspecified Then
             Me.m_LockType = CType(lockType, ADOLockTypeEnum)
         End If
 
