@@ -1,7 +1,6 @@
 Imports DorteTia.VB6Library
 Imports DorteTia.VB6Library.MSDataListLib
 Imports VBRUN = DorteTia.VB6Library.VBRUN
-Imports DorteTia.VB6Library.Internals
 Imports System.Windows.Forms
 Imports System.ComponentModel
 Imports DorteTia.VB6Library.Events
