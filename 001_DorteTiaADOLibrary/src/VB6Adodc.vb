@@ -273,7 +273,7 @@ Partial Public Class VB6Adodc
             m_Recordset = Value
             ' An open Recordset from outside gets the bound controls, buttons and DataSourceOpen
             ' that CreateTheRecordset gives its own.
-            If IgnoreRecordsetEvents OrElse Value Is Nothing OrElse Value.State = 0 Then Exit Property
+            If IgnoreRecordsetEvents OrElse Value Is Nothing OrElse Value.State = ADOObjectStateEnum.adStateClosed Then Exit Property
             For Each ctrl As IVB6BoundControl In BoundControls
                 Value.AddBoundControl(ctrl)
             Next
@@ -377,7 +377,7 @@ refreshWithError:
         ' No restore prompt here, because no record is being edited while opening.
         ShowError(False)
         ' A Connection that no open Recordset holds is closed, or nothing would reach it again.
-        If cnn IsNot Nothing AndAlso (m_Recordset Is Nothing OrElse m_Recordset.State = 0) AndAlso cnn.State <> 0 Then cnn.Close()
+        If cnn IsNot Nothing AndAlso (m_Recordset Is Nothing OrElse m_Recordset.State = ADOObjectStateEnum.adStateClosed) AndAlso cnn.State <> ADOObjectStateEnum.adStateClosed Then cnn.Close()
 
     End Sub
 
@@ -626,7 +626,7 @@ refreshWithError:
         Handles btnMoveFirst.Click, btnMoveLast.Click, btnMoveNext.Click, btnMovePrevious.Click
 
         ' do nothing if Recordset isn't open
-        If Recordset Is Nothing OrElse Recordset.State = 0 Then Exit Sub
+        If Recordset Is Nothing OrElse Recordset.State = ADOObjectStateEnum.adStateClosed Then Exit Sub
 
         '-----------------
         ' Navigation buttons

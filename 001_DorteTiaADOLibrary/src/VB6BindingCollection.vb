@@ -157,7 +157,7 @@ Public Class VB6BindingCollection : Implements IEnumerable
 #Region "Copy data from the recordset to the bound objects through the binding collection"
     Public Sub UpdateControls()
         ' Nothing is copied when the recordset is missing, closed, or has no current record.
-        If Recordset Is Nothing OrElse Recordset.State = 0 OrElse Recordset.BOF OrElse Recordset.EOF Then Exit Sub
+        If Recordset Is Nothing OrElse Recordset.State = ADOObjectStateEnum.adStateClosed OrElse Recordset.BOF OrElse Recordset.EOF Then Exit Sub
         For Each it In bindings
             UpdateControl(it)
         Next
@@ -187,10 +187,10 @@ Public Class VB6BindingCollection : Implements IEnumerable
 
 #Region "Copy data from the bound objects into the Recordset through the binding collection"
     Public Sub UpdateRecordset()
-        If Recordset Is Nothing OrElse Recordset.State = 0 OrElse Recordset.BOF OrElse Recordset.EOF Then Exit Sub
+        If Recordset Is Nothing OrElse Recordset.State = ADOObjectStateEnum.adStateClosed OrElse Recordset.BOF OrElse Recordset.EOF Then Exit Sub
         ' Any of these status bits means the current row is not written back.
-        If (Recordset.Status And 262144) <> 0 Then Exit Sub
-        If (Recordset.Status And 4) <> 0 Then Exit Sub
+        If (Recordset.Status And ADORecordStatusEnum.adRecDBDeleted) <> 0 Then Exit Sub
+        If (Recordset.Status And ADORecordStatusEnum.adRecDeleted) <> 0 Then Exit Sub
         For Each it In bindings
             UpdateRecordsetField(it)
         Next
@@ -201,8 +201,8 @@ Public Class VB6BindingCollection : Implements IEnumerable
     ''' </summary>
     Public Sub UpdateRecordsetField(ByVal bind As VB6Binding)
         If bind.Object Is Nothing OrElse String.IsNullOrEmpty(bind.DataField) Then Exit Sub
-        If (Recordset.Status And 262144) <> 0 Then Exit Sub
-        If (Recordset.Status And 4) <> 0 Then Exit Sub
+        If (Recordset.Status And ADORecordStatusEnum.adRecDBDeleted) <> 0 Then Exit Sub
+        If (Recordset.Status And ADORecordStatusEnum.adRecDeleted) <> 0 Then Exit Sub
 
         ' Simple-bound objects are written back only when flagged as changed.
         If TypeOf bind.Object Is IVB6SimpleBoundClass AndAlso Not bind.DataChanged Then

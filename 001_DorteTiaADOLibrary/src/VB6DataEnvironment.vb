@@ -88,13 +88,13 @@ Public Class VB6DataEnvironment
                 For Each r As ADORecordset In Recordsets
                     ' State is a bit mask and bit 1 marks open. A result set that is open
                     ' while also doing other work still matches and is closed.
-                    If (r.State And 1) <> 0 Then r.Close()
+                    If (r.State And ADOObjectStateEnum.adStateOpen) <> 0 Then r.Close()
                 Next
                 ' Close all opened connections.
                 For Each c As ADOConnection In Connections
                     ' Connections are closed only after every result set has been closed, so
                     ' no result set is left open on a closed connection.
-                    If (c.State And 1) <> 0 Then c.Close()
+                    If (c.State And ADOObjectStateEnum.adStateOpen) <> 0 Then c.Close()
                 Next
                 ' The collections are emptied only after the close loops, because the loops
                 ' enumerate these same collections.
@@ -141,7 +141,7 @@ Public Class VB6DataEnvironment
     Protected Overridable Sub ExecuteCommand(command As ADOCommand, connection As ADOConnection)
         ' A state of 0 means closed. A connection in any other state is reused as is, and a
         ' closed one is opened with its stored connection string.
-        If connection.State = 0 Then connection.Open(Nothing, Nothing, Nothing, -1)
+        If connection.State = ADOObjectStateEnum.adStateClosed Then connection.Open(Nothing, Nothing, Nothing, -1)
         ' The connection is assigned on every run, so the same command can run against
         ' different connections.
         command.ActiveConnection = connection
@@ -152,10 +152,10 @@ Public Class VB6DataEnvironment
     ''' Executes the command and set the command's results in the recordset provided.
     ''' </summary>
     Protected Overridable Sub ExecuteCommand(command As ADOCommand, connection As ADOConnection, recordset As ADORecordset)
-        If connection.State = 0 Then connection.Open(Nothing, Nothing, Nothing, -1)
+        If connection.State = ADOObjectStateEnum.adStateClosed Then connection.Open(Nothing, Nothing, Nothing, -1)
         ' Any non-zero state closes the result set first, so it can be opened again with the
         ' new results and the previous rows are dropped.
-        If recordset.State <> 0 Then recordset.Close()
+        If recordset.State <> ADOObjectStateEnum.adStateClosed Then recordset.Close()
         command.ActiveConnection = connection
         recordset.Open(command, Nothing, ADOCursorTypeEnum.adOpenUnspecified, ADOLockTypeEnum.adLockUnspecified, -1)
     End Sub

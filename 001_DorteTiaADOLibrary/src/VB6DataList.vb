@@ -650,7 +650,7 @@ Public Class VB6DataList
         Dim wasClosed As Boolean
         If RecordsetMoveFirst(recordset, wasClosed) Then
             'now loop on all records from the first
-            Dim dummyRs As ADORecordset = recordset.Clone(1)
+            Dim dummyRs As ADORecordset = recordset.Clone(ADOLockTypeEnum.adLockReadOnly)
             While dummyRs.EOF = False
                 Dim item As New DataListItem(dummyRs(Me.ListField).Value, dummyRs(boundValueField).Value, Nothing)
                 ' Without bookmark support, the item's bookmark stays Nothing, and SelectedItem
