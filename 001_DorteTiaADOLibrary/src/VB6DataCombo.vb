@@ -241,7 +241,7 @@ Public Class VB6DataCombo
             End If
         End Get
         Set(ByVal value As String)
-            BoundValue = CStr(value)
+            BoundValue = value
         End Set
     End Property
     Private m_BoundText As String = ""

@@ -670,7 +670,6 @@ Public Class VB6DataList
         If wasClosed Then
             recordset.Close()
         End If
-        Dim dummy As IVB6DataSource = Me.RealDataSource
     End Sub
 
     '
