@@ -127,11 +127,11 @@ Public Class VB6DataCombo
         End Get
         Set(ByVal value As Object)
             m_RowSource = value
-            Dim re = VB6Utils.GetRealDataSource(value, RowMember)
+            Dim newRealSource = VB6Utils.GetRealDataSource(value, RowMember)
             ' The raw value is always stored, but the list is rebuilt only when it resolves to
             ' a different data source.
-            If Not Object.Equals(RealRowSource, re) Then
-                RealRowSource = re
+            If Not Object.Equals(RealRowSource, newRealSource) Then
+                RealRowSource = newRealSource
                 EnsureRefill()
             End If
         End Set
@@ -269,17 +269,17 @@ Public Class VB6DataCombo
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
     Public ReadOnly Property VisibleCount() As Short
         Get
-            Dim vc As Integer
+            Dim visibleRows As Integer
             If Me.Style <> StyleConstants.VbDlcSimpleCombo Then
-                vc = Me.MaxDropDownItems
+                visibleRows = Me.MaxDropDownItems
             ElseIf Me.Items.Count > 0 Then
                 ' A simple combo fits as many whole rows as the height allows after 25 pixels
                 ' are taken off. For example, a height of 121 with rows of 16 gives (121 - 25)
                 ' \ 16 = 6. The result is then capped at the item count, and it stays 0 when
                 ' the list is empty.
-                vc = (MyBase.Height - 25) \ Me.GetItemHeight(0)
+                visibleRows = (MyBase.Height - 25) \ Me.GetItemHeight(0)
             End If
-            Return CShort(Math.Min(vc, Me.Items.Count))
+            Return CShort(Math.Min(visibleRows, Me.Items.Count))
         End Get
     End Property
 
@@ -345,32 +345,32 @@ Public Class VB6DataCombo
 
         ' When BoundColumn is empty, each item's bound value comes from the same column as its
         ' display text.
-        Dim value As String = CStr(IIf(String.IsNullOrEmpty(BoundColumn), ListField, BoundColumn))
-        If String.IsNullOrEmpty(value) Then Exit Sub
+        Dim boundValueField As String = CStr(IIf(String.IsNullOrEmpty(BoundColumn), ListField, BoundColumn))
+        If String.IsNullOrEmpty(boundValueField) Then Exit Sub
 
         ' The pending flag is cleared only once the list is actually being rebuilt.
         RefillPending = False
         Clearing = True
         Me.Items.Clear()
         Clearing = False
-        Dim eof As Boolean
-        If VB6DataList.RecordsetMoveFirst(rs, eof) Then
-            ' Rows are read from a read-only clone, and the loop moves only r2's cursor, never
+        Dim wasClosed As Boolean
+        If VB6DataList.RecordsetMoveFirst(rs, wasClosed) Then
+            ' Rows are read from a read-only clone, and the loop moves only cloneRs's cursor, never
             ' rs.
-            Dim r2 As ADORecordset = rs.Clone(ADOLockTypeEnum.adLockReadOnly)
-            While Not r2.EOF
-                Dim item As DataListItem = New DataListItem(r2(ListField).Value, r2(value).Value, Nothing)
+            Dim cloneRs As ADORecordset = rs.Clone(ADOLockTypeEnum.adLockReadOnly)
+            While Not cloneRs.EOF
+                Dim item As DataListItem = New DataListItem(cloneRs(ListField).Value, cloneRs(boundValueField).Value, Nothing)
                 ' Without bookmark support the bookmark is not set here, so SelectedItem and
                 ' VisibleItems can return Nothing for that row.
-                If r2.Supports(ADOCursorOptionEnum.adBookmark) Then
-                    item.Bookmark = r2.Bookmark
+                If cloneRs.Supports(ADOCursorOptionEnum.adBookmark) Then
+                    item.Bookmark = cloneRs.Bookmark
                 End If
                 Me.Items.Add(item)
-                r2.MoveNext()
+                cloneRs.MoveNext()
             End While
-            r2.Close()
+            cloneRs.Close()
         End If
-        If eof Then rs.Close()
+        If wasClosed Then rs.Close()
     End Sub
 
     ''' <summary>

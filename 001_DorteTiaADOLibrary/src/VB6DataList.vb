@@ -570,14 +570,14 @@ Public Class VB6DataList
       <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
       Public ReadOnly Property VisibleCount() As Int16
         Get
-            Dim h As Integer = 0
+            Dim visibleRows As Integer = 0
             If Me.Items.Count > 0 Then
                 ' Integer division counts whole rows only. A client height of 100 with item height
                 ' 13 gives 7 rows, capped by the item count, so 3 items give 3. An empty list
                 ' gives 0.
-                h = ClientRectangle.Height \ Me.GetItemHeight(0)
+                visibleRows = ClientRectangle.Height \ Me.GetItemHeight(0)
             End If
-            Return CShort(Math.Min(h, Me.Items.Count))
+            Return CShort(Math.Min(visibleRows, Me.Items.Count))
         End Get
     End Property
 
@@ -650,18 +650,18 @@ Public Class VB6DataList
         Dim wasClosed As Boolean
         If RecordsetMoveFirst(recordset, wasClosed) Then
             'now loop on all records from the first
-            Dim dummyRs As ADORecordset = recordset.Clone(ADOLockTypeEnum.adLockReadOnly)
-            While dummyRs.EOF = False
-                Dim item As New DataListItem(dummyRs(Me.ListField).Value, dummyRs(boundValueField).Value, Nothing)
+            Dim cloneRs As ADORecordset = recordset.Clone(ADOLockTypeEnum.adLockReadOnly)
+            While cloneRs.EOF = False
+                Dim item As New DataListItem(cloneRs(Me.ListField).Value, cloneRs(boundValueField).Value, Nothing)
                 ' Without bookmark support, the item's bookmark stays Nothing, and SelectedItem
                 ' and VisibleItems return Nothing for it.
-                If dummyRs.Supports(ADOCursorOptionEnum.adBookmark) Then
-                    item.Bookmark = dummyRs.Bookmark
+                If cloneRs.Supports(ADOCursorOptionEnum.adBookmark) Then
+                    item.Bookmark = cloneRs.Bookmark
                 End If
                 Items.Add(item)
-                dummyRs.MoveNext()
+                cloneRs.MoveNext()
             End While
-            dummyRs.Close()
+            cloneRs.Close()
         End If
 
         ' Only a recordset opened by RecordsetMoveFirst is closed here; one that was already open
