@@ -29,14 +29,14 @@ Friend Module Support
 			FindAssemblyHandler(Nothing, resolveArgs)
 			' Creating the gateway object forces its type to load through the handler; the object
 			' is not kept.
-			InstantiateMyType(currentDomain)
+			InstantiateGatewayType(currentDomain)
 			' Set only after the type was created, so a call that fails is repeated in full next
 			' time.
 			_ReferenceInitialized = True
 		End If
 	End Sub
 
-	Private Sub InstantiateMyType(domain As AppDomain)
+	Private Sub InstantiateGatewayType(domain As AppDomain)
 		Using gatewayInstance As Object = domain.CreateInstanceAndUnwrap(_AssemblyName, "FendaVelGatewayInterface.clsGWayFendaVel")
 		End Using
 	End Sub
