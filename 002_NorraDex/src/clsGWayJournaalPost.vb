@@ -289,15 +289,15 @@ Public Class clsGWayJournaalPost
     ''' the caller's variable.
     ''' </summary>
     Public Function mtdGetJournaalRegelOpIndex(ByRef parIndex As Integer) As clsGWayJournaalRegel
-        Dim jr As Object
+        Dim varJournaalRegelInternal As Object
         Try
-            jr = varClsGWayJournaalPostType.GetMethod("mtdGetJournaalRegelOpIndex").Invoke(varClsGWayJournaalPost, New Object() {parIndex})
+            varJournaalRegelInternal = varClsGWayJournaalPostType.GetMethod("mtdGetJournaalRegelOpIndex").Invoke(varClsGWayJournaalPost, New Object() {parIndex})
         Catch ex As System.Exception
             Throw ex.InnerException
         End Try
         ' Each call builds a new wrapper around the returned gateway line, so two calls for the
         ' same index give different wrapper instances.
-        Return New clsGWayJournaalRegel(jr)
+        Return New clsGWayJournaalRegel(varJournaalRegelInternal)
     End Function
 
     Public Sub mtdJpRegelRemove(ByVal parIndex As Integer)
@@ -311,15 +311,15 @@ Public Class clsGWayJournaalPost
     End Sub
 
     Public Function mtdJpRegelAdd() As clsGWayJournaalRegel
-        Dim jr As Object
+        Dim varJournaalRegelInternal As Object
         Try
-            jr = varClsGWayJournaalPostType.GetMethod("mtdJpRegelAdd").Invoke(varClsGWayJournaalPost, New Object() {})
+            varJournaalRegelInternal = varClsGWayJournaalPostType.GetMethod("mtdJpRegelAdd").Invoke(varClsGWayJournaalPost, New Object() {})
         Catch ex As System.Exception
             Throw ex.InnerException
         End Try
         ' Wraps the line the gateway created, so callers can fill it in through the returned
         ' object.
-        Return New clsGWayJournaalRegel(jr)
+        Return New clsGWayJournaalRegel(varJournaalRegelInternal)
     End Function
 
     Public ReadOnly Property prpAantalRegels() As Integer
