@@ -780,7 +780,7 @@ Public Class clsGWayFendaVel
     Function mtdGWayJournaalPostGet(ByVal parJournaalPostID As Integer) As clsGWayJournaalPost
         Dim varJournaalPostInternal As Object
         Try
-            varJournaalPostInternal = (varClsGWayFendaVelType.GetMethod("mtdGWayJournaalPostGet").Invoke(varClsGWayFendaVel, New Object() {parJournaalPostID}))
+            varJournaalPostInternal = varClsGWayFendaVelType.GetMethod("mtdGWayJournaalPostGet").Invoke(varClsGWayFendaVel, New Object() {parJournaalPostID})
         Catch ex As Exception
             Throw ex.InnerException
         End Try
