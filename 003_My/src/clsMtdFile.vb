@@ -110,15 +110,15 @@ Public Class clsMtdFile
     ''' </summary>
     Public Shared Function mtdFileDelete(ByVal parFolderFileExtArray() As String) As Boolean
 
-        Dim strDatabaseName As String
+        Dim strFolderFileExt As String
         Dim b_OK As Boolean = True
 
         Try
             If parFolderFileExtArray Is Nothing Then
                 Return True
             End If
-            For Each strDatabaseName In parFolderFileExtArray
-                If mtdFileDelete(strDatabaseName) = False Then
+            For Each strFolderFileExt In parFolderFileExtArray
+                If mtdFileDelete(strFolderFileExt) = False Then
                     b_OK = False
                 End If
             Next
