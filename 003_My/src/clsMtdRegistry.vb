@@ -245,7 +245,7 @@ Public Class clsMtdRegistry
         'HKEY_PERFORMANCE_DATA (hidden) Info on current performance statistics of your PC  HKEY_PERFORMANCE_DATA\  
         'HKEY_USERS Info on all the current users of your PC  HKEY_USERS\
         Dim bseWindowsRegistryBaseKey As Microsoft.Win32.RegistryKey = Nothing
-        Dim bseRegistrykey2 As Microsoft.Win32.RegistryKey = Nothing
+        Dim bseRegistrySubKey As Microsoft.Win32.RegistryKey = Nothing
         Dim blnKeyChangeable As Boolean = False
         Dim intErrorNumber As Integer = 0
 
@@ -273,24 +273,24 @@ Public Class clsMtdRegistry
 
             ' The subkey is opened writable. If it is missing, CreateSubKey creates it together
             ' with any missing parent keys.
-            bseRegistrykey2 = bseWindowsRegistryBaseKey.OpenSubKey(parRegistryPreFolder & parRegistryFolder, True)
+            bseRegistrySubKey = bseWindowsRegistryBaseKey.OpenSubKey(parRegistryPreFolder & parRegistryFolder, True)
             'If the key can be open to write
-            If bseRegistrykey2 Is Nothing Then
-                bseRegistrykey2 = bseWindowsRegistryBaseKey.CreateSubKey(parRegistryPreFolder & parRegistryFolder)
+            If bseRegistrySubKey Is Nothing Then
+                bseRegistrySubKey = bseWindowsRegistryBaseKey.CreateSubKey(parRegistryPreFolder & parRegistryFolder)
             End If
 
             If parRegistryKey = "" Then
                 ' An empty name writes the unnamed default value of the key.
-                bseRegistrykey2.SetValue(Nothing, parValue)
+                bseRegistrySubKey.SetValue(Nothing, parValue)
             Else
-                bseRegistrykey2.SetValue(parRegistryKey, parValue)
+                bseRegistrySubKey.SetValue(parRegistryKey, parValue)
             End If
-            bseRegistrykey2.Close()
+            bseRegistrySubKey.Close()
 
         Catch
             ' Any failure, for example missing write access to LocalMachine, is reported only as
             ' False.
-            If bseRegistrykey2 IsNot Nothing Then bseRegistrykey2.Close()
+            If bseRegistrySubKey IsNot Nothing Then bseRegistrySubKey.Close()
             Return False
         End Try
 
@@ -331,8 +331,8 @@ Public Class clsMtdRegistry
         'HKEY_LOCAL_MACHINE The computer-specific entry. A computer administrator can configure a computer system for all types of users at this location  HKEY_LOCAL_MACHINE\  
         'HKEY_PERFORMANCE_DATA (hidden) Info on current performance statistics of your PC  HKEY_PERFORMANCE_DATA\  
         'HKEY_USERS Info on all the current users of your PC  HKEY_USERS\
-        Dim bseRegistrykey1 As Microsoft.Win32.RegistryKey = Nothing
-        Dim bseRegistrykey2 As Microsoft.Win32.RegistryKey
+        Dim bseWindowsRegistryBaseKey As Microsoft.Win32.RegistryKey = Nothing
+        Dim bseRegistrySubKey As Microsoft.Win32.RegistryKey
         Dim strRegistryPath, strRegistryKey As String
         Dim intPointer As Integer
         Dim blnValueIsDoubled As Boolean = False
@@ -347,17 +347,17 @@ Public Class clsMtdRegistry
 
             Select Case parBaseRegistryKey
                 Case enmBaseRegistryKey.encBaseRegistryKeyClassesRoot
-                    bseRegistrykey1 = Microsoft.Win32.Registry.ClassesRoot
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.ClassesRoot
                 Case enmBaseRegistryKey.encBaseRegistryKeyCurrentConfig
-                    bseRegistrykey1 = Microsoft.Win32.Registry.CurrentConfig
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.CurrentConfig
                 Case enmBaseRegistryKey.encBaseRegistryKeyCurrentUser
-                    bseRegistrykey1 = Microsoft.Win32.Registry.CurrentUser
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.CurrentUser
                 Case enmBaseRegistryKey.encBaseRegistryKeyLocalMachine
-                    bseRegistrykey1 = Microsoft.Win32.Registry.LocalMachine
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.LocalMachine
                 Case enmBaseRegistryKey.encBaseRegistryKeyPerformanceData
-                    bseRegistrykey1 = Microsoft.Win32.Registry.PerformanceData
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.PerformanceData
                 Case enmBaseRegistryKey.encBaseRegistryKeyUsers
-                    bseRegistrykey1 = Microsoft.Win32.Registry.Users
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.Users
             End Select
 
             parRegistryPreFolder = clsMtdStringNet.mtdStringCharEndWith(parRegistryPreFolder, Chr(&H5C)) 'Backslash
@@ -368,25 +368,25 @@ Public Class clsMtdRegistry
 
             strRegistryPath = parRegistryPreFolder & parRegistryFolder & lstrRegistryBaseKey
             ' This handle is read-only. Writes further down go through a key that is created anew.
-            bseRegistrykey2 = bseRegistrykey1.OpenSubKey(strRegistryPath, False)
+            bseRegistrySubKey = bseWindowsRegistryBaseKey.OpenSubKey(strRegistryPath, False)
             'If the key is open to read
 
-            If bseRegistrykey2 Is Nothing Then
+            If bseRegistrySubKey Is Nothing Then
                 ' On first use of the list, the subkey is created and the value becomes entry 1.
-                bseRegistrykey2 = bseRegistrykey1.CreateSubKey(strRegistryPath)
-                bseRegistrykey2.SetValue(parRegistryBaseKey & "1", parValue)
-                bseRegistrykey2.Close()
+                bseRegistrySubKey = bseWindowsRegistryBaseKey.CreateSubKey(strRegistryPath)
+                bseRegistrySubKey.SetValue(parRegistryBaseKey & "1", parValue)
+                bseRegistrySubKey.Close()
                 Return True
             End If
 
             'Fill the string list with the old values
-            Dim lintPointer2 As Integer = bseRegistrykey2.ValueCount
-            Dim lstrValues(lintPointer2) As String
-            For Each lstrKey As String In bseRegistrykey2.GetValueNames
+            Dim lintValueCount As Integer = bseRegistrySubKey.ValueCount
+            Dim lstrValues(lintValueCount) As String
+            For Each lstrKey As String In bseRegistrySubKey.GetValueNames
                 strRegistryKey = lstrKey
                 intPointer = clsMtdConv.mtdConvToInteger(clsMtdStringNet.mtdStringWordsDeleteLeading(strRegistryKey, parRegistryBaseKey))
-                If intPointer > 0 And intPointer <= lintPointer2 Then
-                    lstrValues(intPointer) = LCase(bseRegistrykey2.GetValue(strRegistryKey, "").ToString)
+                If intPointer > 0 And intPointer <= lintValueCount Then
+                    lstrValues(intPointer) = LCase(bseRegistrySubKey.GetValue(strRegistryKey, "").ToString)
                 End If
             Next
             lstrValues = clsMtdArray.mtdArrayEmptyRemove(lstrValues)
@@ -426,14 +426,14 @@ Public Class clsMtdRegistry
             End If
 
             'Write back registry values
-            bseRegistrykey2.Close()
-            bseRegistrykey1.DeleteSubKey(strRegistryPath)
-            bseRegistrykey2 = bseRegistrykey1.CreateSubKey(strRegistryPath)
+            bseRegistrySubKey.Close()
+            bseWindowsRegistryBaseKey.DeleteSubKey(strRegistryPath)
+            bseRegistrySubKey = bseWindowsRegistryBaseKey.CreateSubKey(strRegistryPath)
             For intPointer = 1 To UBound(lstrValues)
                 ' Entries are written back as the base key plus 1, 2, 3 and so on, without gaps.
-                bseRegistrykey2.SetValue(parRegistryBaseKey & CStr(intPointer), lstrValues(intPointer))
+                bseRegistrySubKey.SetValue(parRegistryBaseKey & CStr(intPointer), lstrValues(intPointer))
             Next
-            bseRegistrykey2.Close()
+            bseRegistrySubKey.Close()
             Return True
 
         Catch
@@ -473,8 +473,8 @@ Public Class clsMtdRegistry
         'HKEY_LOCAL_MACHINE The computer-specific entry. A computer administrator can configure a computer system for all types of users at this location  HKEY_LOCAL_MACHINE\  
         'HKEY_PERFORMANCE_DATA (hidden) Info on current performance statistics of your PC  HKEY_PERFORMANCE_DATA\  
         'HKEY_USERS Info on all the current users of your PC  HKEY_USERS\
-        Dim bseRegistrykey1 As Microsoft.Win32.RegistryKey = Nothing
-        Dim bseRegistrykey2 As Microsoft.Win32.RegistryKey
+        Dim bseWindowsRegistryBaseKey As Microsoft.Win32.RegistryKey = Nothing
+        Dim bseRegistrySubKey As Microsoft.Win32.RegistryKey
         Dim strRegistryPath, strRegistryKey As String
         Dim intPointer As Integer
 
@@ -482,17 +482,17 @@ Public Class clsMtdRegistry
 
             Select Case parBaseRegistryKey
                 Case enmBaseRegistryKey.encBaseRegistryKeyClassesRoot
-                    bseRegistrykey1 = Microsoft.Win32.Registry.ClassesRoot
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.ClassesRoot
                 Case enmBaseRegistryKey.encBaseRegistryKeyCurrentConfig
-                    bseRegistrykey1 = Microsoft.Win32.Registry.CurrentConfig
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.CurrentConfig
                 Case enmBaseRegistryKey.encBaseRegistryKeyCurrentUser
-                    bseRegistrykey1 = Microsoft.Win32.Registry.CurrentUser
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.CurrentUser
                 Case enmBaseRegistryKey.encBaseRegistryKeyLocalMachine
-                    bseRegistrykey1 = Microsoft.Win32.Registry.LocalMachine
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.LocalMachine
                 Case enmBaseRegistryKey.encBaseRegistryKeyPerformanceData
-                    bseRegistrykey1 = Microsoft.Win32.Registry.PerformanceData
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.PerformanceData
                 Case enmBaseRegistryKey.encBaseRegistryKeyUsers
-                    bseRegistrykey1 = Microsoft.Win32.Registry.Users
+                    bseWindowsRegistryBaseKey = Microsoft.Win32.Registry.Users
             End Select
 
             parRegistryPreFolder = clsMtdStringNet.mtdStringCharEndWith(parRegistryPreFolder, Chr(&H5C)) 'Backslash
@@ -500,14 +500,14 @@ Public Class clsMtdRegistry
             Dim lstrRegistryBaseKey As String = clsMtdStringNet.mtdStringCharEndRemove(parRegistryBaseKey, Chr(&H5C)) 'Backslash
 
             strRegistryPath = parRegistryPreFolder & parRegistryFolder & lstrRegistryBaseKey
-            bseRegistrykey2 = bseRegistrykey1.OpenSubKey(strRegistryPath, False)
+            bseRegistrySubKey = bseWindowsRegistryBaseKey.OpenSubKey(strRegistryPath, False)
             'If the key is open to read
             Dim lstrValues(0) As String
-            If bseRegistrykey2 Is Nothing Then
+            If bseRegistrySubKey Is Nothing Then
                 Return lstrValues
             End If
 
-            For Each lstrKey As String In bseRegistrykey2.GetValueNames
+            For Each lstrKey As String In bseRegistrySubKey.GetValueNames
                 strRegistryKey = lstrKey
                 intPointer = clsMtdConv.mtdConvToInteger(clsMtdStringNet.mtdStringWordsDeleteLeading(strRegistryKey, parRegistryBaseKey))
                 If intPointer > 0 And intPointer <= parEntriesMax Then
@@ -516,10 +516,10 @@ Public Class clsMtdRegistry
                     ' parEntriesMax 5, a value whose suffix is 6 is left out.
                     If intPointer > UBound(lstrValues) Then ReDim Preserve lstrValues(intPointer)
                     ' Values come back as stored. No lowercasing happens on this side.
-                    lstrValues(intPointer) = bseRegistrykey2.GetValue(strRegistryKey, "").ToString
+                    lstrValues(intPointer) = bseRegistrySubKey.GetValue(strRegistryKey, "").ToString
                 End If
             Next
-            bseRegistrykey2.Close()
+            bseRegistrySubKey.Close()
 
             Return clsMtdArray.mtdArrayEmptyRemove(lstrValues)
 
