@@ -41,8 +41,8 @@ Public Class clsMtdDrive
                     parDriveReady = True
                     parDriveType = DriveType.Network
                     parDriveRemovable = False
-                    parDriveSpaceDisk = 2147483647
-                    parDriveSpaceFree = 2147483647
+                    parDriveSpaceDisk = Integer.MaxValue
+                    parDriveSpaceFree = Integer.MaxValue
 
                 Else
                     ' DriveInfo accepts a single drive letter. For "E:\backup\x.zip" the root is
