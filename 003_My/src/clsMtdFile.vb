@@ -30,14 +30,12 @@ Public Class clsMtdFile
     ''' </summary>
     Public Shared Function mtdFileNameFullGet(ByVal parFileNameShort As String) As String
 
-        Dim strFullName As String
         Dim objFileInfo As System.IO.FileInfo
 
         If parFileNameShort = "" Then Return ""
 
         objFileInfo = New FileInfo(parFileNameShort)
-        strFullName = objFileInfo.FullName
-        Return strFullName
+        Return objFileInfo.FullName
 
     End Function
 
@@ -46,11 +44,7 @@ Public Class clsMtdFile
     ''' </summary>
     Public Shared Function mtdFileNamePostFixInsert(ByVal parFolderFileExtName As String, ByVal parPostFix As String) As String
 
-        Dim strFileName As String
-
-        strFileName = clsMtdFolder.mtdFolderNameGet(parFolderFileExtName) + Path.GetFileNameWithoutExtension(parFolderFileExtName) + parPostFix + Path.GetExtension(parFolderFileExtName)
-
-        Return strFileName
+        Return clsMtdFolder.mtdFolderNameGet(parFolderFileExtName) + Path.GetFileNameWithoutExtension(parFolderFileExtName) + parPostFix + Path.GetExtension(parFolderFileExtName)
 
     End Function
 
@@ -184,7 +178,6 @@ Public Class clsMtdFile
         Dim b_QuestionFiles As Boolean
         Dim b_DriveReady As Boolean
         Dim int_FileNr As Integer
-        Dim strFileMessage As String
 
         strDriveName = ""
         int_FileNr = 0
@@ -280,8 +273,7 @@ Public Class clsMtdFile
                             ' name. Example: "E:\backup.zip" for file 2 gives "E:\backup
                             ' Bestand2.zip".
                             strFolderFileExtName_New = mtdFileNamePostFixInsert(parFolderFileExt, " Bestand" + CStr(int_FileNr))
-                            strFileMessage = strFolderFileExtName_New
-                            RaiseEvent evtFilesMoveToRemovableDisk(strFileMessage)
+                            RaiseEvent evtFilesMoveToRemovableDisk(strFolderFileExtName_New)
                             objFileInfoArrayWas(int_FileNr - 1).MoveTo(strFolderFileExtName_New)
 
                             ' After MoveTo this FileInfo points at the copy on the disk. Refresh

@@ -59,15 +59,13 @@ Public Class clsMtdFolder
     Public Shared Function mtdFolderNameGet(ByVal parFolderFileExtName As String) As String
 
         Dim strTemp As String
-        Dim str_FolderName As String
 
         If parFolderFileExtName = "" Then
             Return ""
         End If
 
         strTemp = clsMtdFile.mtdFileNameFullGet(parFolderFileExtName)
-        str_FolderName = clsMtdStringNet.mtdStringCharEndWith(Path.GetDirectoryName(strTemp), "\")
-        Return str_FolderName
+        Return clsMtdStringNet.mtdStringCharEndWith(Path.GetDirectoryName(strTemp), "\")
 
     End Function
 
