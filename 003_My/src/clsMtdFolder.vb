@@ -58,14 +58,14 @@ Public Class clsMtdFolder
     ''' </summary>
     Public Shared Function mtdFolderNameGet(ByVal parFolderFileExtName As String) As String
 
-        Dim strTemp As String
+        Dim strFullName As String
 
         If parFolderFileExtName = "" Then
             Return ""
         End If
 
-        strTemp = clsMtdFile.mtdFileNameFullGet(parFolderFileExtName)
-        Return clsMtdStringNet.mtdStringCharEndWith(Path.GetDirectoryName(strTemp), "\")
+        strFullName = clsMtdFile.mtdFileNameFullGet(parFolderFileExtName)
+        Return clsMtdStringNet.mtdStringCharEndWith(Path.GetDirectoryName(strFullName), "\")
 
     End Function
 

@@ -544,13 +544,13 @@ Public Class clsMtdStringNet
     ''' </summary>
     Public Shared Function mtdStringRandomCreate(ByVal parString As String, ByVal parLength As Integer) As String
 
-        Dim R As System.Security.Cryptography.RandomNumberGenerator = System.Security.Cryptography.RandomNumberGenerator.Create()
+        Dim objRandomGenerator As System.Security.Cryptography.RandomNumberGenerator = System.Security.Cryptography.RandomNumberGenerator.Create()
         Dim bytRandom(3) As Byte
         Dim intChar As Integer
         Dim strRandomString As New DorteTia.VB6Library.StringBuilder6
 
         For intChar = 1 To parLength
-            R.GetBytes(bytRandom)
+            objRandomGenerator.GetBytes(bytRandom)
             ' The +1 is needed because Mid is 1-based.
             strRandomString &= Mid(parString, CInt(BitConverter.ToUInt32(bytRandom, 0) Mod CUInt(parString.Length)) + 1, 1)
         Next
