@@ -38,7 +38,7 @@ Public Class clsMtdScreen
     ''' </summary>
     ''' <remarks>
     ''' </remarks>
-    Private Const SRCCOPY As Integer = 13369376
+    Private Const SRCCOPY As Integer = &HCC0020
 
 
     '''<summary>
