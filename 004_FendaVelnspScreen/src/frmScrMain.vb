@@ -54,10 +54,10 @@ Public Class frmScrMain
     End Sub
 
     Private Sub mnuScreenshotTotalClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotTotalClipboard.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
-            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToClipboard)
+            objScreenshot.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToClipboard)
         Catch ex As Exception
             ' Failures are shown as a message and not rethrown, so one failed capture does not end
             ' the tray application.
@@ -65,72 +65,72 @@ Public Class frmScrMain
         End Try
     End Sub
     Private Sub mnuScreenshotTotalFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotTotalFile.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
-            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFile)
+            objScreenshot.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFile)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
     End Sub
 
     Private Sub mnuScreenshotSelectPartToClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotSelectPartToClipboard.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
-            clsScreenshotMonitor1.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToClipboard)
+            objScreenshot.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToClipboard)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
     End Sub
     Private Sub mnuScreenshotSelectPartToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotSelectPartToFile.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
-            clsScreenshotMonitor1.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToFile)
+            objScreenshot.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToFile)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
     End Sub
 
     Private Sub mnuScreenshotTotalMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotTotalMail.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
-            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFendaVel)
+            objScreenshot.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFendaVel)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
     End Sub
 
     Private Sub mnuScreenshotSelectPartToMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenshotSelectPartToMail.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
-            clsScreenshotMonitor1.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToFendaVel)
+            objScreenshot.mtdScreenshotPart(clsScreenshot.enmActieSoort.encSaveToFendaVel)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
     End Sub
 
     Private Sub mnuScreenShotSelectAppToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotSelectAppToFile.Click
-        Dim frmScrAppSelect1 As New frmScrAppSelect
-        Dim RectangleApp1 As Rectangle
-        Dim clsScreenShot1 As New clsScreenShot
+        Dim objFrmScrAppSelect As New frmScrAppSelect
+        Dim varRectangleApp As Rectangle
+        Dim objScreenshot As New clsScreenshot
 
         ' Cancelling the application choice captures nothing, so no file, clipboard or mail action
         ' happens.
-        If frmScrAppSelect1.ShowDialog() = DialogResult.OK Then
+        If objFrmScrAppSelect.ShowDialog() = DialogResult.OK Then
             Try
                 'rectangle genereren vanuit geselecteerde applicatie
-                RectangleApp1 = frmScrAppSelect1.prpRectangleGet
+                varRectangleApp = objFrmScrAppSelect.prpRectangleGet
 
                 ' The pause gives the closed selection dialog time to disappear from the screen.
                 ' Otherwise it can still be painted inside the captured rectangle.
                 Thread.Sleep(250)
 
                 'screenshot van rectangle maken
-                clsScreenShot1.mtdScreenshotPartGet(RectangleApp1)
+                objScreenshot.mtdScreenshotPartGet(varRectangleApp)
 
                 ' Capture is finished by this point. Only after this pause is focus moved back to
                 ' this form before saving.
@@ -140,28 +140,28 @@ Public Class frmScrMain
                 clsMtdWindow.mtdWindowFocusSet(Me.Handle, True)
 
                 'screenshot opslaan naar bestand
-                clsScreenShot1.mtdSave(clsScreenshot.enmActieSoort.encSaveToFile)
+                objScreenshot.mtdSave(clsScreenshot.enmActieSoort.encSaveToFile)
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
             End Try
         End If
-        frmScrAppSelect1.Dispose()
+        objFrmScrAppSelect.Dispose()
     End Sub
 
     Private Sub mnuScreenShotSelectAppToClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotSelectAppToClipboard.Click
-        Dim frmScrAppSelect1 As New frmScrAppSelect
-        Dim RectangleApp1 As Rectangle
-        Dim clsScreenShot1 As New clsScreenShot
+        Dim objFrmScrAppSelect As New frmScrAppSelect
+        Dim varRectangleApp As Rectangle
+        Dim objScreenshot As New clsScreenshot
 
-        If frmScrAppSelect1.ShowDialog() = DialogResult.OK Then
+        If objFrmScrAppSelect.ShowDialog() = DialogResult.OK Then
             Try
                 'rectangle genereren vanuit geselecteerde applicatie
-                RectangleApp1 = frmScrAppSelect1.prpRectangleGet
+                varRectangleApp = objFrmScrAppSelect.prpRectangleGet
 
                 Thread.Sleep(250)
 
                 'screenshot van rectangle maken
-                clsScreenShot1.mtdScreenshotPartGet(RectangleApp1)
+                objScreenshot.mtdScreenshotPartGet(varRectangleApp)
 
                 Thread.Sleep(250)
 
@@ -169,29 +169,29 @@ Public Class frmScrMain
                 clsMtdWindow.mtdWindowFocusSet(Me.Handle, True)
 
                 'screenshot opslaan naar klembord
-                clsScreenShot1.mtdSave(clsScreenshot.enmActieSoort.encSaveToClipboard)
+                objScreenshot.mtdSave(clsScreenshot.enmActieSoort.encSaveToClipboard)
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
             End Try
         End If
-        frmScrAppSelect1.Dispose()
+        objFrmScrAppSelect.Dispose()
 
     End Sub
 
     Private Sub mnuScreenShotSelectAppToMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotSelectAppToMail.Click
-        Dim frmScrAppSelect1 As New frmScrAppSelect
-        Dim RectangleApp1 As Rectangle
-        Dim clsScreenShot1 As New clsScreenShot
+        Dim objFrmScrAppSelect As New frmScrAppSelect
+        Dim varRectangleApp As Rectangle
+        Dim objScreenshot As New clsScreenshot
 
-        If frmScrAppSelect1.ShowDialog() = DialogResult.OK Then
+        If objFrmScrAppSelect.ShowDialog() = DialogResult.OK Then
             Try
                 'rectangle genereren vanuit geselecteerde applicatie
-                RectangleApp1 = frmScrAppSelect1.prpRectangleGet
+                varRectangleApp = objFrmScrAppSelect.prpRectangleGet
 
                 Thread.Sleep(250)
 
                 'screenshot van rectangle maken
-                clsScreenShot1.mtdScreenshotPartGet(RectangleApp1)
+                objScreenshot.mtdScreenshotPartGet(varRectangleApp)
 
                 Thread.Sleep(250)
 
@@ -199,12 +199,12 @@ Public Class frmScrMain
                 clsMtdWindow.mtdWindowFocusSet(Me.Handle, True)
 
                 'screenshot versturen per mail
-                clsScreenShot1.mtdSave(clsScreenshot.enmActieSoort.encSaveToFendaVel)
+                objScreenshot.mtdSave(clsScreenshot.enmActieSoort.encSaveToFendaVel)
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
             End Try
         End If
-        frmScrAppSelect1.Dispose()
+        objFrmScrAppSelect.Dispose()
     End Sub
 
     ''' <summary>
@@ -225,38 +225,38 @@ Public Class frmScrMain
     End Sub
 
     Private Sub mnuScreenShotTotalTimedClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotTotalTimedClipboard.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
             ' This blocks the UI thread for the full 10 seconds promised by the menu text. Tray
             ' menu clicks and hotkey messages wait in the queue until the capture has run.
             Threading.Thread.Sleep(10000)
 
-            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToClipboard)
+            objScreenshot.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToClipboard)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
     End Sub
 
     Private Sub mnuScreenShotTotalTimedFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotTotalTimedFile.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
             Threading.Thread.Sleep(10000)
 
-            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFile)
+            objScreenshot.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFile)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
     End Sub
 
     Private Sub mnuScreenShotTotalTimedMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuScreenShotTotalTimedMail.Click
-        Dim clsScreenshotMonitor1 As New clsScreenshot
+        Dim objScreenshot As New clsScreenshot
 
         Try
             Threading.Thread.Sleep(10000)
 
-            clsScreenshotMonitor1.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFendaVel)
+            objScreenshot.mtdScreenshotTotal(clsScreenshot.enmActieSoort.encSaveToFendaVel)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Schermafdruk")
         End Try
