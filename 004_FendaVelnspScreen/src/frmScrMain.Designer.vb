@@ -19,7 +19,7 @@ Partial Class frmScrMain
     'Do not modify it using the code editor.
     Friend WithEvents notifyFendaVel As System.Windows.Forms.NotifyIcon
     Friend WithEvents mnuMain As System.Windows.Forms.ContextMenu
-    Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuSeparator As System.Windows.Forms.MenuItem
     Friend WithEvents mnuExit As System.Windows.Forms.MenuItem
     Friend WithEvents mnuScreenshotTotal As System.Windows.Forms.MenuItem
     Friend WithEvents mnuScreenshotTotalFile As System.Windows.Forms.MenuItem
@@ -32,7 +32,7 @@ Partial Class frmScrMain
     Friend WithEvents mnuScreenShotSelectAppToClipboard As System.Windows.Forms.MenuItem
     Friend WithEvents mnuScreenshotTotalMail As System.Windows.Forms.MenuItem
     Friend WithEvents mnuScreenshotSelectPartToMail As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem1 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuScreenShotTotalTimed As System.Windows.Forms.MenuItem
     Friend WithEvents mnuScreenShotTotalTimedFile As System.Windows.Forms.MenuItem
     Friend WithEvents mnuScreenShotTotalTimedClipboard As System.Windows.Forms.MenuItem
     Friend WithEvents mnuScreenShotTotalTimedMail As System.Windows.Forms.MenuItem
@@ -55,11 +55,11 @@ Partial Class frmScrMain
         Me.mnuScreenShotSelectAppToFile = New System.Windows.Forms.MenuItem
         Me.mnuScreenShotSelectAppToClipboard = New System.Windows.Forms.MenuItem
         Me.mnuScreenShotSelectAppToMail = New System.Windows.Forms.MenuItem
-        Me.MenuItem1 = New System.Windows.Forms.MenuItem
+        Me.mnuScreenShotTotalTimed = New System.Windows.Forms.MenuItem
         Me.mnuScreenShotTotalTimedFile = New System.Windows.Forms.MenuItem
         Me.mnuScreenShotTotalTimedClipboard = New System.Windows.Forms.MenuItem
         Me.mnuScreenShotTotalTimedMail = New System.Windows.Forms.MenuItem
-        Me.MenuItem2 = New System.Windows.Forms.MenuItem
+        Me.mnuSeparator = New System.Windows.Forms.MenuItem
         Me.mnuExit = New System.Windows.Forms.MenuItem
         Me.SuspendLayout()
         '
@@ -71,7 +71,7 @@ Partial Class frmScrMain
         '
         'mnuMain
         '
-        Me.mnuMain.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuScreenshotTotal, Me.mnuScreenShotSelectPart, Me.mnuScreenShotSelectApp, Me.MenuItem1, Me.MenuItem2, Me.mnuExit})
+        Me.mnuMain.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuScreenshotTotal, Me.mnuScreenShotSelectPart, Me.mnuScreenShotSelectApp, Me.mnuScreenShotTotalTimed, Me.mnuSeparator, Me.mnuExit})
         '
         'mnuScreenshotTotal
         '
@@ -136,11 +136,11 @@ Partial Class frmScrMain
         Me.mnuScreenShotSelectAppToMail.Index = 2
         Me.mnuScreenShotSelectAppToMail.Text = "Mail"
         '
-        'MenuItem1
+        'mnuScreenShotTotalTimed
         '
-        Me.MenuItem1.Index = 3
-        Me.MenuItem1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuScreenShotTotalTimedFile, Me.mnuScreenShotTotalTimedClipboard, Me.mnuScreenShotTotalTimedMail})
-        Me.MenuItem1.Text = "Maak schermafdruk (geheel over 10 sec)"
+        Me.mnuScreenShotTotalTimed.Index = 3
+        Me.mnuScreenShotTotalTimed.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuScreenShotTotalTimedFile, Me.mnuScreenShotTotalTimedClipboard, Me.mnuScreenShotTotalTimedMail})
+        Me.mnuScreenShotTotalTimed.Text = "Maak schermafdruk (geheel over 10 sec)"
         '
         'mnuScreenShotTotalTimedFile
         '
@@ -157,10 +157,10 @@ Partial Class frmScrMain
         Me.mnuScreenShotTotalTimedMail.Index = 2
         Me.mnuScreenShotTotalTimedMail.Text = "Mail"
         '
-        'MenuItem2
+        'mnuSeparator
         '
-        Me.MenuItem2.Index = 4
-        Me.MenuItem2.Text = "-"
+        Me.mnuSeparator.Index = 4
+        Me.mnuSeparator.Text = "-"
         '
         'mnuExit
         '
