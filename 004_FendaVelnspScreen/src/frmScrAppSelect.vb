@@ -23,9 +23,9 @@ Public Class frmScrAppSelect
     ''' </summary>
     Private Sub mtdLoadApps()
         ' Proceslijst aanmaken
-        Dim parFendavelProcesses As System.Diagnostics.Process()
+        Dim parProcesses As System.Diagnostics.Process()
         ' Ophalen van processen 
-        parFendavelProcesses = System.Diagnostics.Process.GetProcesses
+        parProcesses = System.Diagnostics.Process.GetProcesses
         ' Lijst legen
         lstApps.Items.Clear()
         ' Lijst data bron instellen
@@ -33,7 +33,7 @@ Public Class frmScrAppSelect
         ' Voor elke applicatie in de zoekactie
         Dim parProcess As System.Diagnostics.Process
 
-        For Each parProcess In parFendavelProcesses
+        For Each parProcess In parProcesses
             ' Selecteer enkel de window - applicaties
             If parProcess.MainWindowTitle.Length > 0 Then
                 ' Voeg deze als een item in de lijst toe
