@@ -1,11 +1,11 @@
 #!/usr/bin/env bash
-# Starts the screenshot program (004) under the current DISPLAY, or, when none is set, in Xvfb
+# Starts the screenshot program (FendaVel.nspScreen) under the current DISPLAY, or, when none is set, in Xvfb
 # with a window manager (openbox) and a system tray (trayer) for its tray icon.
 # Arguments go to the program (e.g. /full /opslaan). Build first with ./build.sh --no-test.
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 export TEMP="${TEMP:-/tmp}"
-exe=004_FendaVelnspScreen/src/bin/Debug/FendaVelnspScreen.exe
+exe=FendaVel.nspScreen/bin/Debug/FendaVelnspScreen.exe
 # Mono's processes are named after the binary that runs them: a link to mono named after the
 # program lets its check for a copy that already runs (GetProcessesByName) find that copy.
 mono="${exe%.exe}"

@@ -2,7 +2,7 @@ Imports System.IO
 Imports Microsoft.Win32
 Imports Xunit
 
-' The jobs of 003_My (App) as a caller calls them, and the rules they rest on. Registry tests use
+' The jobs of App as a caller calls them, and the rules they rest on. Registry tests use
 ' the key Software\BackendMyTests of CurrentUser and remove it; files live in a temp folder of
 ' their own.
 Public Class MyTests

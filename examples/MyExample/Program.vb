@@ -1,6 +1,6 @@
 Imports System.IO
 
-' Calls a few jobs of 003_My (App) as a caller does and prints what they give. Its registry
+' Calls a few jobs of App as a caller does and prints what they give. Its registry
 ' entries (CurrentUser\Software\BackendMyExample) are removed at the end.
 Module Program
 
